@@ -1,0 +1,388 @@
+Imports LGInterfaces
+Imports System.Windows.Forms
+Imports System.Data.SqlClient
+Imports System.Data.OleDb
+
+Partial Public Class SQLServerPlugin
+    Implements ILGSQLPlugin, ILGCSPlugin, ILGVBPlugin
+
+    Private Property SQLAuthRB As RadioButton
+    Private Property WindowsAuthRB As RadioButton
+
+#Region "Common Functions"
+
+    Private Function IsCSKeyWord(ByVal keyword As String) As Boolean
+        'Keywords reserved
+        Dim tmpKeyword = LCase(keyword)
+        ' The name is lowercased first, so the check ignores case. For example, "Class" and
+        ' "CLASS" both return True. Contextual words such as partial, where, yield, orderby and
+        ' value are included as well.
+        If tmpKeyword = "abstract" Or tmpKeyword = "new" Or tmpKeyword = "event" Or tmpKeyword = "struct" Or _
+            tmpKeyword = "as" Or tmpKeyword = "explicit" Or tmpKeyword = "null" Or tmpKeyword = "switch" Or _
+            tmpKeyword = "base" Or tmpKeyword = "extern" Or tmpKeyword = "object" Or tmpKeyword = "this" Or _
+            tmpKeyword = "bool" Or tmpKeyword = "false" Or tmpKeyword = "operator" Or tmpKeyword = "throw" Or _
+            tmpKeyword = "break" Or tmpKeyword = "finally" Or tmpKeyword = "out" Or tmpKeyword = "true" Or _
+            tmpKeyword = "byte" Or tmpKeyword = "fixed" Or tmpKeyword = "override" Or tmpKeyword = "try" Or _
+            tmpKeyword = "case" Or tmpKeyword = "float" Or tmpKeyword = "params" Or tmpKeyword = "typeof" Or _
+            tmpKeyword = "catch" Or tmpKeyword = "for" Or tmpKeyword = "private" Or tmpKeyword = "uint" Or _
+            tmpKeyword = "char" Or tmpKeyword = "foreach" Or tmpKeyword = "protected" Or tmpKeyword = "ulong" Or _
+            tmpKeyword = "checked" Or tmpKeyword = "goto" Or tmpKeyword = "public" Or tmpKeyword = "unchecked" Or _
+            tmpKeyword = "class" Or tmpKeyword = "if" Or tmpKeyword = "readonly" Or tmpKeyword = "unsafe" Or _
+            tmpKeyword = "const" Or tmpKeyword = "implicit" Or tmpKeyword = "ref" Or tmpKeyword = "ushort" Or _
+            tmpKeyword = "continue" Or tmpKeyword = "in" Or tmpKeyword = "return" Or tmpKeyword = "using" Or _
+            tmpKeyword = "int" Or tmpKeyword = "decimal" Or tmpKeyword = "sbyte" Or tmpKeyword = "virtual" Or _
+            tmpKeyword = "default" Or tmpKeyword = "interface" Or tmpKeyword = "sealed" Or tmpKeyword = "volatile" Or _
+            tmpKeyword = "delegate" Or tmpKeyword = "internal" Or tmpKeyword = "short" Or tmpKeyword = "void" Or _
+            tmpKeyword = "do" Or tmpKeyword = "is" Or tmpKeyword = "sizeof" Or tmpKeyword = "while" Or _
+            tmpKeyword = "double" Or tmpKeyword = "lock" Or tmpKeyword = "stackalloc" Or tmpKeyword = "else" Or _
+            tmpKeyword = "long" Or tmpKeyword = "static" Or tmpKeyword = "enum" Or tmpKeyword = "namespace" Or _
+            tmpKeyword = "string" Or tmpKeyword = "partial" Or tmpKeyword = "where" Or tmpKeyword = "yield" Or _
+            tmpKeyword = "orderby" Or tmpKeyword = "value" Then
+            Return True
+        End If
+        Return False
+    End Function
+    Protected Function GetVBType(ByVal SQLType As String) As String
+        ' A SQL type name is first turned into an OleDbType, so both overloads share one mapping.
+        Return GetVBType(GetOLEType(SQLType))
+    End Function
+    Protected Function GetVBType(ByVal TypeName As OleDb.OleDbType) As String
+        If TypeName = OleDbType.BigInt Then
+            Return "Int64"
+        ElseIf TypeName = OleDbType.VarBinary Or TypeName = OleDbType.Binary Or _
+            TypeName = OleDbType.LongVarBinary Then
+            Return "Byte()"
+        ElseIf TypeName = OleDbType.Boolean Then
+            Return "Boolean"
+        ElseIf TypeName = OleDbType.BSTR Or TypeName = OleDbType.WChar Or _
+            TypeName = OleDbType.VarWChar Or TypeName = OleDbType.Char Or _
+            TypeName = OleDbType.VarChar Or TypeName = OleDbType.LongVarChar Or _
+            TypeName = OleDbType.LongVarWChar Then
+            Return "String"
+        ElseIf TypeName = OleDbType.VarNumeric Or TypeName = OleDbType.Currency Or _
+            TypeName = OleDbType.Decimal Or TypeName = OleDbType.Numeric Then
+            Return "Decimal"
+        ElseIf TypeName = OleDbType.Filetime Or TypeName = OleDbType.Date Or _
+            TypeName = OleDbType.DBDate Or TypeName = OleDbType.DBTimeStamp Then
+            Return "DateTime"
+        ElseIf TypeName = OleDbType.DBTime Then
+            Return "TimeSpan"
+        ElseIf TypeName = OleDbType.Double Then
+            Return "Double"
+        ElseIf TypeName = OleDbType.Error Then
+            Return "Exception"
+        ElseIf TypeName = OleDbType.Guid Then
+            Return "Guid"
+        ElseIf TypeName = OleDbType.Integer Then
+            Return "Integer"
+        ElseIf TypeName = OleDbType.Single Then
+            Return "Single"
+        ElseIf TypeName = OleDbType.SmallInt Then
+            Return "Int16"
+        ElseIf TypeName = OleDbType.TinyInt Then
+            ' OleDbType.TinyInt is signed and maps to SByte. UnsignedTinyInt maps to Byte.
+            Return "SByte"
+        ElseIf TypeName = OleDbType.UnsignedBigInt Then
+            Return "UInt64"
+        ElseIf TypeName = OleDbType.UnsignedInt Then
+            Return "UInt32"
+        ElseIf TypeName = OleDbType.UnsignedSmallInt Then
+            Return "UInt16"
+        ElseIf TypeName = OleDbType.UnsignedTinyInt Then
+            Return "Byte"
+        Else
+            ' Any OleDbType not listed above falls back to Object.
+            Return "Object"
+        End If
+    End Function
+    Protected Function GetCSType(ByVal SQLType As String) As String
+        Return GetCSType(GetOLEType(SQLType))
+    End Function
+    ''' <summary>
+    ''' This mirrors GetVBType. Only the names that C# spells as keywords differ (byte[], bool,
+    ''' string, int, byte), while the framework type names are valid in both languages. Keep the two
+    ''' tables in step when adding a type.
+    ''' </summary>
+    Protected Function GetCSType(ByVal TypeName As OleDb.OleDbType) As String
+        If TypeName = OleDbType.BigInt Then
+            Return "Int64"
+        ElseIf TypeName = OleDbType.VarBinary Or TypeName = OleDbType.Binary Or _
+            TypeName = OleDbType.LongVarBinary Then
+            Return "byte[]"
+        ElseIf TypeName = OleDbType.Boolean Then
+            Return "bool"
+        ElseIf TypeName = OleDbType.BSTR Or TypeName = OleDbType.WChar Or _
+            TypeName = OleDbType.VarWChar Or TypeName = OleDbType.Char Or _
+            TypeName = OleDbType.VarChar Or TypeName = OleDbType.LongVarChar Or _
+            TypeName = OleDbType.LongVarWChar Then
+            Return "string"
+        ElseIf TypeName = OleDbType.VarNumeric Or TypeName = OleDbType.Currency Or _
+            TypeName = OleDbType.Decimal Or TypeName = OleDbType.Numeric Then
+            Return "Decimal"
+        ElseIf TypeName = OleDbType.Filetime Or TypeName = OleDbType.Date Or _
+            TypeName = OleDbType.DBDate Or TypeName = OleDbType.DBTimeStamp Then
+            Return "DateTime"
+        ElseIf TypeName = OleDbType.DBTime Then
+            Return "TimeSpan"
+        ElseIf TypeName = OleDbType.Double Then
+            Return "Double"
+        ElseIf TypeName = OleDbType.Error Then
+            Return "Exception"
+        ElseIf TypeName = OleDbType.Guid Then
+            Return "Guid"
+        ElseIf TypeName = OleDbType.Integer Then
+            Return "int"
+        ElseIf TypeName = OleDbType.Single Then
+            Return "Single"
+        ElseIf TypeName = OleDbType.SmallInt Then
+            Return "Int16"
+        ElseIf TypeName = OleDbType.TinyInt Then
+            Return "SByte"
+        ElseIf TypeName = OleDbType.UnsignedBigInt Then
+            Return "UInt64"
+        ElseIf TypeName = OleDbType.UnsignedInt Then
+            Return "UInt32"
+        ElseIf TypeName = OleDbType.UnsignedSmallInt Then
+            Return "UInt16"
+        ElseIf TypeName = OleDbType.UnsignedTinyInt Then
+            Return "byte"
+        Else
+            Return "Object"
+        End If
+    End Function
+    'Fix quotes in a string so that code will be generated correctly.
+    Private Function FixVBQuotes(ByVal oldStr As String) As String
+        ' VB escapes a quote by doubling it. For example, say "hi" becomes say ""hi"". A Nothing
+        ' argument throws.
+        Return oldStr.Replace("""", """""")
+    End Function
+    Private Function FixCSQuotes(ByVal oldStr As String) As String
+        ' C# escapes a quote with a backslash. For example, say "hi" becomes say \"hi\". A Nothing
+        ' argument throws.
+        Return oldStr.Replace("""", "\""")
+    End Function
+
+#End Region
+
+#Region "ILGPlugins"
+
+    Public ReadOnly Property LGTargetVersion() As String Implements ILGSQLPlugin.LGTargetVersion, ILGCSPlugin.LGTargetVersion, ILGVBPlugin.LGTargetVersion
+        Get
+            Return "1.00"
+        End Get
+    End Property
+
+    Public Property DotNetTargetVersion() As DotNetVersions Implements ILGSQLPlugin.DotNetTargetVersion, ILGCSPlugin.DotNetTargetVersion, ILGVBPlugin.DotNetTargetVersion
+        Get
+            Return m_dotNetVersion
+        End Get
+        Set(ByVal value As DotNetVersions)
+            m_dotNetVersion = value
+        End Set
+    End Property
+    Public ReadOnly Property PluginName() As String Implements ILGSQLPlugin.PluginName, ILGCSPlugin.PluginName, ILGVBPlugin.PluginName
+        Get
+            Return "SQL Server 2000/2005/2008 Plugin"
+        End Get
+    End Property
+
+    Public ReadOnly Property PluginVersion() As String Implements ILGSQLPlugin.PluginVersion, ILGCSPlugin.PluginVersion, ILGVBPlugin.PluginVersion
+        Get
+            Return "1.00"
+        End Get
+    End Property
+
+    Public ReadOnly Property FriendlyName() As String Implements ILGSQLPlugin.FriendlyName, ILGCSPlugin.FriendlyName, ILGVBPlugin.FriendlyName
+        Get
+            Return "SQL Server Plugin"
+        End Get
+    End Property
+
+    Public ReadOnly Property DatabaseName() As String Implements ILGSQLPlugin.DatabaseName
+        Get
+            ' This stays Nothing until CreateLayersButtonPressed has read the database text box.
+            Return m_DatabaseName
+        End Get
+    End Property
+    Public ReadOnly Property IsPrimaryKeyIdentity(ByVal TableName As String) As Boolean Implements ILGSQLPlugin.IsPrimaryKeyIdentity
+        Get
+            Return IsIdentityField(TableName, GetPrimaryKey(TableName))
+        End Get
+    End Property
+    Public ReadOnly Property IsThereAPrimaryKey(ByVal TableName As String) As Boolean Implements ILGSQLPlugin.IsThereAPrimaryKey
+        Get
+            ' A view always counts as having a key, even when HasPrimaryKey finds none.
+            If HasPrimaryKey(TableName) OrElse IsView(TableName) Then
+                Return True
+            Else
+                Return False
+            End If
+        End Get
+    End Property
+    Public Sub LGInitialize() Implements ILGSQLPlugin.LGInitialize, ILGCSPlugin.LGInitialize, ILGVBPlugin.LGInitialize
+        ' SQL auth is assumed until CreateLayersButtonPressed reads the radio button.
+        m_SQLAuthChecked = True
+
+        AddGUIElements()
+    End Sub
+    Public Sub LGDestroy() Implements ILGSQLPlugin.LGDestroy, ILGCSPlugin.LGDestroy, ILGVBPlugin.LGDestroy
+        ' Each setting is written from the text box found by its name. The four names here must
+        ' match those read in PluginSelected and CreateLayersButtonPressed.
+        RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Server", _
+                         CType(FetchControl("SQLServerPluginTextBox1"), TextBox).Text)
+        RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "UserName", _
+                         CType(FetchControl("SQLServerPluginTextBox2"), TextBox).Text)
+        RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Password", _
+                         CType(FetchControl("SQLServerPluginTextBox3"), TextBox).Text)
+        RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Database", _
+                         CType(FetchControl("SQLServerPluginTextBox4"), TextBox).Text)
+        ' The value is stored as the text "True" or "False", which PluginSelected reads back. It
+        ' reflects the last CreateLayersButtonPressed call, or True if there was none since
+        ' LGInitialize.
+        If m_SQLAuthChecked Then
+            RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "SqlAuth", "True")
+        Else
+            RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "SqlAuth", "False")
+        End If
+    End Sub
+    Public Sub PluginSelected() Implements ILGSQLPlugin.PluginSelected, ILGCSPlugin.PluginSelected, ILGVBPlugin.PluginSelected
+        ' The GUI elements are added before the named text boxes below are looked up and filled.
+        AddGUIElements()
+
+        Dim val As String = ""
+        Dim tmp As String = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Server", val)
+        CType(FetchControl("SQLServerPluginTextBox1"), TextBox).Text = tmp
+        tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "UserName", val)
+        CType(FetchControl("SQLServerPluginTextBox2"), TextBox).Text = tmp
+        tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Password", val)
+        CType(FetchControl("SQLServerPluginTextBox3"), TextBox).Text = tmp
+        tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Database", val)
+        CType(FetchControl("SQLServerPluginTextBox4"), TextBox).Text = tmp
+        tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "SqlAuth", val)
+        ' The match is case-sensitive. An empty value or exactly "False" selects Windows auth, and
+        ' anything else, even "false", selects SQL auth.
+        If tmp = "" Or tmp = "False" Then
+            'Record missing or set to false, default to windows auth.
+            WindowsAuthRB.Checked = True
+        Else
+            SQLAuthRB.Checked = True
+        End If
+
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' Only objects owned by dbo in m_DatabaseName are checked, and only the first returned row is
+    ''' examined. A missing object gives False.
+    ''' </summary>
+    Private Function IsView(ByVal TableName As String) As Boolean
+        Dim SQLCmd As New SqlCommand
+        'Declarations
+        Dim sq As SqlDataAdapter
+        SQLCmd.CommandType = CommandType.StoredProcedure
+        SQLCmd.Connection = GetConnection()
+        SQLCmd.CommandText = "sp_tables"
+        SQLCmd.Parameters.Add("@table_qualifier", SqlDbType.NVarChar)
+        SQLCmd.Parameters.Add("@table_owner", SqlDbType.NVarChar)
+        SQLCmd.Parameters.Add("@table_name", SqlDbType.NVarChar)
+        Dim tmpTable As DataTable = Nothing
+        Dim ds As New DataSet
+        ' The database name comes from the last CreateLayersButtonPressed call.
+        SQLCmd.Parameters("@table_qualifier").Value = m_DatabaseName
+        SQLCmd.Parameters("@table_owner").Value = "dbo"
+        SQLCmd.Parameters("@table_name").Value = TableName
+        sq = New SqlDataAdapter
+        sq.SelectCommand = SQLCmd
+        sq.Fill(ds)
+        ' This guards against an empty result, so an unknown name returns False instead of
+        ' failing.
+        If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
+            ' TABLE_TYPE is trimmed and lowercased before the compare, so "VIEW " also matches.
+            If CType(ds.Tables(0).Rows(0)("TABLE_TYPE"), String).Trim.ToLower() = "view" Then
+                Return True
+            End If
+        End If
+        Return False
+    End Function
+    ''' <summary>
+    ''' This returns both tables and views owned by dbo, marking each with IsView.
+    ''' </summary>
+    Public Function GetTables() As LGTableCollection Implements ILGSQLPlugin.GetTables
+        Dim SQLCmd As New SqlCommand
+        'Declarations
+        Dim sq As SqlDataAdapter
+        SQLCmd.CommandType = CommandType.StoredProcedure
+        SQLCmd.Connection = GetConnection()
+        SQLCmd.CommandText = "sp_tables"
+        SQLCmd.Parameters.Add("@table_qualifier", SqlDbType.NVarChar)
+        SQLCmd.Parameters.Add("@table_owner", SqlDbType.NVarChar)
+        SQLCmd.Parameters.Add("@table_type", SqlDbType.NVarChar)
+        Dim tmpTable As DataTable = Nothing
+        Dim ds As New DataSet
+        Dim ds2 As New DataSet
+        SQLCmd.Parameters("@table_qualifier").Value = m_DatabaseName
+        SQLCmd.Parameters("@table_owner").Value = "dbo"
+        ' sp_tables takes its table type as a list of quoted names, so the single quotes are part
+        ' of the value. Without them the filter would not match the type.
+        SQLCmd.Parameters("@table_type").Value = "'table'"
+        sq = New SqlDataAdapter
+        sq.SelectCommand = SQLCmd
+        sq.Fill(ds)
+
+        ' The same command is reused for views. Only the type parameter really changes, and the
+        ' view rows come back in the same columns as the table rows.
+        SQLCmd.Parameters("@table_qualifier").Value = m_DatabaseName
+        SQLCmd.Parameters("@table_owner").Value = "dbo"
+        SQLCmd.Parameters("@table_type").Value = "'view'"
+        sq = New SqlDataAdapter
+        sq.SelectCommand = SQLCmd
+        sq.Fill(ds2)
+
+        For Each drow As DataRow In ds2.Tables(0).Rows
+            ' Views are copied into the first result, so the list holds all tables first and then
+            ' all views.
+            ds.Tables(0).ImportRow(drow)
+        Next
+
+        Dim retVal As New LGTableCollection
+        For Each drow As DataRow In ds.Tables(0).Rows
+            Dim tmpTbl As New LGTable
+            ' These system tables are skipped by exact, case-sensitive name. A table named
+            ' "SysUsers" would still be listed.
+            If CType(drow("TABLE_NAME"), String) = "dtproperties" Or CType(drow("TABLE_NAME"), String) = "syscolumns" Or _
+                CType(drow("TABLE_NAME"), String) = "sysdepends" Or CType(drow("TABLE_NAME"), String) = "syscomments" Or _
+                CType(drow("TABLE_NAME"), String) = "sysfilegroups" Or CType(drow("TABLE_NAME"), String) = "sysfiles" Or _
+                CType(drow("TABLE_NAME"), String) = "sysfiles1" Or CType(drow("TABLE_NAME"), String) = "sysforeignkeys" Or _
+                CType(drow("TABLE_NAME"), String) = "sysproperties" Or CType(drow("TABLE_NAME"), String) = "sysusers" Or _
+                CType(drow("TABLE_NAME"), String) = "sysconstraints" Or CType(drow("TABLE_NAME"), String) = "syssegments" Or _
+                CType(drow("TABLE_NAME"), String) = "sysdiagrams" Then
+                Continue For
+            End If
+            ' TABLE_TYPE is trimmed and lowercased so that the view test does not depend on case.
+            If CType(drow("TABLE_TYPE"), String).ToLower().Trim() = "view" Then
+                tmpTbl.IsView = True
+            Else
+                tmpTbl.IsView = False
+            End If
+            tmpTbl.TableName = CType(drow("TABLE_NAME"), String)
+            retVal.Add(tmpTbl)
+        Next
+
+        Return retVal
+    End Function
+
+    Public Sub CreateLayersButtonPressed() Implements ILGCSPlugin.CreateLayersButtonPressed, ILGVBPlugin.CreateLayersButtonPressed
+        ' Only direct children of the options control are searched. Any field whose control is not
+        ' found keeps its previous value, which may be Nothing.
+        For Each ctl As Control In m_OptionsControl.Controls
+            If ctl.Name = "SQLServerPluginTextBox1" Then m_ServerName = CType(ctl, TextBox).Text
+            If ctl.Name = "SQLServerPluginTextBox2" Then m_UserName = CType(ctl, TextBox).Text
+            If ctl.Name = "SQLServerPluginTextBox3" Then m_Password = CType(ctl, TextBox).Text
+            If ctl.Name = "SQLServerPluginTextBox4" Then m_DatabaseName = CType(ctl, TextBox).Text
+            ' This only records whether RadioButton1 is checked. LGDestroy saves that state as the
+            ' SqlAuth setting.
+            If ctl.Name = "SQLServerPluginRadioButton1" Then m_SQLAuthChecked = CType(ctl, RadioButton).Checked
+        Next
+    End Sub
+End Class

@@ -1,0 +1,729 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Data.OleDb
+Imports System
+Imports System.Windows.Forms
+Imports LGInterfaces
+Imports Microsoft.Win32
+
+Partial Public Class MSAccessPlugin
+    Implements ILGSQLPlugin
+    Implements ILGCSPlugin
+    Implements ILGVBPlugin
+
+    ''' <summary>
+    ''' Maps the type name to an OleDbType first, so string and enum inputs give the same VB
+    ''' names.
+    ''' </summary>
+    Protected Function GetVBType(ByVal SQLType As String) As String
+        Return GetVBType(GetOLEType(SQLType))
+    End Function
+
+    ''' <summary>
+    ''' Any type not listed falls back to Object. TinyInt maps to signed SByte; only
+    ''' UnsignedTinyInt maps to Byte.
+    ''' </summary>
+    Protected Function GetVBType(ByVal TypeName As OleDbType) As String
+
+        If TypeName = OleDbType.BigInt Then
+            Return "Int64"
+        ElseIf TypeName = OleDbType.VarBinary Or TypeName = OleDbType.Binary Or TypeName = OleDbType.LongVarBinary Then
+            Return "Byte()"
+        ElseIf TypeName = OleDbType.Boolean Then
+            Return "Boolean"
+        ElseIf TypeName = OleDbType.BSTR Or TypeName = OleDbType.WChar Or TypeName = OleDbType.VarWChar Or _
+               TypeName = OleDbType.Char Or TypeName = OleDbType.VarChar Or TypeName = OleDbType.LongVarChar Or TypeName = OleDbType.LongVarWChar Then
+            Return "String"
+        ElseIf TypeName = OleDbType.VarNumeric Or TypeName = OleDbType.Currency Or TypeName = OleDbType.Decimal Or TypeName = OleDbType.Numeric Then
+            Return "Decimal"
+        ElseIf TypeName = OleDbType.Filetime Or TypeName = OleDbType.Date Or TypeName = OleDbType.DBDate Or TypeName = OleDbType.DBTimeStamp Then
+            Return "DateTime"
+        ElseIf TypeName = OleDbType.DBTime Then
+            Return "TimeSpan"
+        ElseIf TypeName = OleDbType.Double Then
+            Return "Double"
+        ElseIf TypeName = OleDbType.Error Then
+            Return "Exception"
+        ElseIf TypeName = OleDbType.Guid Then
+            Return "Guid"
+        ElseIf TypeName = OleDbType.Integer Then
+            Return "Integer"
+        ElseIf TypeName = OleDbType.Single Then
+            Return "Single"
+        ElseIf TypeName = OleDbType.SmallInt Then
+            Return "Int16"
+        ElseIf TypeName = OleDbType.TinyInt Then
+            Return "SByte"
+        ElseIf TypeName = OleDbType.UnsignedBigInt Then
+            Return "UInt64"
+        ElseIf TypeName = OleDbType.UnsignedInt Then
+            Return "UInt32"
+        ElseIf TypeName = OleDbType.UnsignedSmallInt Then
+            Return "UInt16"
+        ElseIf TypeName = OleDbType.UnsignedTinyInt Then
+            Return "Byte"
+        Else
+            Return "Object"
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Same mapping as GetVBType, but with C# spellings for arrays, bool, string, int and byte.
+    ''' </summary>
+    Protected Function GetCSType(ByVal SQLType As String) As String
+        Return GetCSType(GetOLEType(SQLType))
+    End Function
+
+    ''' <summary>
+    ''' The branches must match GetVBType one for one, so the VB and C# output keep the same
+    ''' types.
+    ''' </summary>
+    Protected Function GetCSType(ByVal TypeName As OleDbType) As String
+
+        If TypeName = OleDbType.BigInt Then
+            Return "Int64"
+        ElseIf TypeName = OleDbType.VarBinary Or TypeName = OleDbType.Binary Or TypeName = OleDbType.LongVarBinary Then
+            Return "byte[]"
+        ElseIf TypeName = OleDbType.Boolean Then
+            Return "bool"
+        ElseIf TypeName = OleDbType.BSTR Or TypeName = OleDbType.WChar Or TypeName = OleDbType.VarWChar Or _
+               TypeName = OleDbType.Char Or TypeName = OleDbType.VarChar Or TypeName = OleDbType.LongVarChar Or TypeName = OleDbType.LongVarWChar Then
+            Return "string"
+        ElseIf TypeName = OleDbType.VarNumeric Or TypeName = OleDbType.Currency Or TypeName = OleDbType.Decimal Or TypeName = OleDbType.Numeric Then
+            Return "Decimal"
+        ElseIf TypeName = OleDbType.Filetime Or TypeName = OleDbType.Date Or TypeName = OleDbType.DBDate Or TypeName = OleDbType.DBTimeStamp Then
+            Return "DateTime"
+        ElseIf TypeName = OleDbType.DBTime Then
+            Return "TimeSpan"
+        ElseIf TypeName = OleDbType.Double Then
+            Return "Double"
+        ElseIf TypeName = OleDbType.Error Then
+            Return "Exception"
+        ElseIf TypeName = OleDbType.Guid Then
+            Return "Guid"
+        ElseIf TypeName = OleDbType.Integer Then
+            Return "int"
+        ElseIf TypeName = OleDbType.Single Then
+            Return "Single"
+        ElseIf TypeName = OleDbType.SmallInt Then
+            Return "Int16"
+        ElseIf TypeName = OleDbType.TinyInt Then
+            Return "SByte"
+        ElseIf TypeName = OleDbType.UnsignedBigInt Then
+            Return "UInt64"
+        ElseIf TypeName = OleDbType.UnsignedInt Then
+            Return "UInt32"
+        ElseIf TypeName = OleDbType.UnsignedSmallInt Then
+            Return "UInt16"
+        ElseIf TypeName = OleDbType.UnsignedTinyInt Then
+            Return "byte"
+        Else
+            Return "Object"
+        End If
+    End Function
+
+    Private Function FixVBQuotes(ByVal oldStr As String) As String
+        ' Doubles each quote so the text can sit inside a VB string literal. Example: say "hi"
+        ' becomes say ""hi"".
+        Return oldStr.Replace(Chr(34), Chr(34) & Chr(34))
+    End Function
+
+    Private Function FixCSQuotes(ByVal oldStr As String) As String
+        ' Backslashes must be doubled before quotes are escaped; in the other order the
+        ' backslash added before each quote would be doubled too. Example: a"b\c becomes
+        ' a\"b\\c.
+        Return oldStr.Replace(Chr(92), Chr(92) & Chr(92)).Replace(Chr(34), Chr(92) & Chr(34))
+    End Function
+
+#Region " Layer Options "
+
+#End Region
+
+#Region " Implement ILGPlugin "
+
+    Public ReadOnly Property LGTargetVersion() As String Implements ILGPlugin.LGTargetVersion
+        Get
+            LGTargetVersion = "1.00"
+        End Get
+    End Property
+
+    Public Property DotNetTargetVersion() As LGInterfaces.DotNetVersions Implements LGInterfaces.ILGPlugin.DotNetTargetVersion
+        Get
+            Return m_dotNetVersion
+        End Get
+        Set(ByVal Value As LGInterfaces.DotNetVersions)
+            m_dotNetVersion = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property PluginName() As String Implements ILGPlugin.PluginName
+        Get
+            PluginName = "Microsoft Access Plugin"
+        End Get
+    End Property
+
+
+    Public ReadOnly Property PluginVersion() As String Implements ILGPlugin.PluginVersion
+        Get
+            PluginVersion = "1.00"
+        End Get
+    End Property
+
+    Public ReadOnly Property FriendlyName() As String Implements ILGSQLPlugin.FriendlyName, ILGCSPlugin.FriendlyName, ILGVBPlugin.FriendlyName
+        Get
+            Return "Microsoft Access Plugin"
+        End Get
+    End Property
+
+#End Region
+
+#Region " SQL Implement ILGSQLPlugin "
+    Public ReadOnly Property DatabaseName() As String Implements ILGSQLPlugin.DatabaseName
+        Get
+            DatabaseName = m_DatabaseFileName
+        End Get
+
+    End Property
+
+    ''' <summary>
+    ''' Reports whether the table's primary key field is an identity field.
+    ''' </summary>
+    Public ReadOnly Property IsPrimaryKeyIdentity(ByVal TableName As String) As Boolean Implements ILGSQLPlugin.IsPrimaryKeyIdentity
+        Get
+            Return IsIdentityField(TableName, GetPrimaryKey(TableName))
+        End Get
+    End Property
+
+    Public ReadOnly Property IsThereAPrimaryKey(ByVal TableName As String) As Boolean Implements ILGSQLPlugin.IsThereAPrimaryKey
+        Get
+            ' Views always report a key, even when HasPrimaryKey finds none.
+            If (HasPrimaryKey(TableName) = False) AndAlso IsView(TableName) = False Then
+                Return False
+            End If
+            Return True
+        End Get
+    End Property
+
+
+#End Region
+
+#Region " GUI Implement ILGPlugin "
+
+
+    Public Sub LGInitialize() Implements ILGPlugin.LGInitialize
+        AddGUIElements()
+    End Sub
+
+    ''' <summary>
+    ''' The path in the text box is saved before the connection is closed. It is saved even if
+    ''' no connection was ever opened.
+    ''' </summary>
+    Public Sub LGDestroy() Implements ILGPlugin.LGDestroy
+        WriteToRegistry(RegistryHive.CurrentUser, "Software\Sample Vendor\LayerGen MMX\MSAccess Plugin\", "FileName", CType(FetchControl("MSAccessPluginTextBox1"), TextBox).Text)
+
+        ' SqlConnection is only set once Create Layers has been pressed.
+        If SqlConnection Is Nothing Then Exit Sub
+        SqlConnection.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Restores the last saved database path into the text box. ret is passed as the default
+    ''' value for RegValue.
+    ''' </summary>
+    Public Sub PluginSelected() Implements ILGPlugin.PluginSelected
+        AddGUIElements()
+
+        Dim ret As String = ""
+        Dim FileName As String = RegValue(RegistryHive.CurrentUser, "Software\Sample Vendor\LayerGen MMX\MSAccess Plugin\", "FileName", ret)
+        CType(FetchControl("MSAccessPluginTextBox1"), TextBox).Text = FileName
+
+    End Sub
+
+
+#End Region
+
+#Region " SQL Implement ILGSQLPlugin "
+
+    Private Function IsView(ByVal TableName As String) As Boolean
+        Return IsAccessView(TableName)
+    End Function
+
+    Public Function GetTables() As LGInterfaces.LGTableCollection Implements LGInterfaces.ILGSQLPlugin.GetTables
+        Dim t As New LGTableCollection
+        Dim schemaTable As New DataTable
+        Dim Done As Boolean = False
+
+        ' Tables and views are read separately and merged, so the result holds both with
+        ' TABLE_TYPE telling them apart.
+        schemaTable = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+               New Object() {Nothing, Nothing, Nothing, "Table"})
+
+        schemaTable.Merge(SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+               New Object() {Nothing, Nothing, Nothing, "View"}))
+
+        ' Removing a row shifts the later rows down, so the scan stops at the first match and
+        ' restarts from the top. The loop ends only after a full pass removes nothing.
+        While Done = False
+            Dim count As Integer = schemaTable.Rows.Count
+
+            Dim Removed As Boolean = False
+
+            ' Rows whose name starts with sp_, in any case, are left out of the list.
+            For i As Integer = 0 To count - 1 Step 1
+                If CStr(schemaTable.Rows(i).Item("TABLE_NAME")).StartsWith("sp_", StringComparison.CurrentCultureIgnoreCase) = True Then
+                    schemaTable.Rows.RemoveAt(i)
+                    Removed = True
+                    Exit For
+                End If
+            Next
+
+            If Removed Then
+                Removed = False
+            Else
+                Removed = False
+                Done = True
+            End If
+        End While
+
+
+        For Each row As DataRow In schemaTable.Rows
+            Dim newt As New LGTable
+
+            ' IsAccessView reads the schema again for every row instead of using TABLE_TYPE
+            ' from this row.
+            newt.IsView = IsAccessView(row.Item("TABLE_NAME"))
+
+            newt.TableName = row.Item("TABLE_NAME")
+            t.Add(newt)
+        Next
+        Return t
+
+    End Function
+
+    Public Sub AutoInsertProcedures(ByVal Procedures As String) Implements ILGSQLPlugin.AutoInsertProcedures
+
+    End Sub
+
+#End Region
+
+#Region " Get Fields "
+
+    Private Function GetTablesDataTable() As DataTable
+
+        Dim t As New LGTableCollection
+        Dim schemaTable As New DataTable
+        Dim Done As Boolean = False
+
+        schemaTable = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+               New Object() {Nothing, Nothing, Nothing, "Table"})
+
+        schemaTable.Merge(SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+               New Object() {Nothing, Nothing, Nothing, "View"}))
+
+        ' Same sp_ filtering as GetTables, so both methods see the same set of tables and
+        ' views.
+        While Done = False
+            Dim count As Integer = schemaTable.Rows.Count
+
+            Dim Removed As Boolean = False
+
+            For i As Integer = 0 To count - 1 Step 1
+                If CStr(schemaTable.Rows(i).Item("TABLE_NAME")).StartsWith("sp_", StringComparison.CurrentCultureIgnoreCase) = True Then
+                    schemaTable.Rows.RemoveAt(i)
+                    Removed = True
+                    Exit For
+                End If
+            Next
+
+            If Removed Then
+                Removed = False
+            Else
+                Removed = False
+                Done = True
+            End If
+        End While
+
+        Return schemaTable
+    End Function
+
+#Region " Access "
+    ''' <summary>
+    ''' Compares names ignoring case and surrounding spaces. A name that is not found counts as
+    ''' not a view.
+    ''' </summary>
+    Private Function IsAccessView(ByVal TableName As String) As Boolean
+
+        ' Each call reads the schema again, so GetTables runs one schema query per listed
+        ' table.
+        Dim t As DataTable = GetTablesDataTable()
+        For Each row As DataRow In t.Rows
+            If CStr(row.Item("TABLE_NAME")).ToUpper.Trim = TableName.Trim.ToUpper Then
+                If CStr(row.Item("TABLE_TYPE")).ToUpper.Trim = "VIEW" Then
+                    Return True
+                Else
+                    Return False
+                End If
+            End If
+        Next
+
+        Return False
+
+    End Function
+#End Region
+
+
+#End Region
+
+#Region " Create Layers Form "
+
+    ''' <summary>
+    ''' Must run before any schema or query method, because they all use the connection opened
+    ''' here.
+    ''' </summary>
+    Public Sub CreateLayersButtonPressed() Implements ILGSQLPlugin.CreateLayersButtonPressed, ILGCSPlugin.CreateLayersButtonPressed, ILGVBPlugin.CreateLayersButtonPressed
+
+        For Each ctrl As Control In m_OptionsControl.Controls
+            If ctrl.Name = "MSAccessPluginTextBox1" Then
+                m_DatabaseFileName = CType(ctrl, TextBox).Text
+            End If
+        Next
+
+        ' Every press creates and opens a new connection from the current file name.
+        SqlConnection = New OleDbConnection(GetConnectionString)
+        SqlConnection.Open()
+    End Sub
+
+    Protected Sub CreateStoredProcedureGetAll(ByVal outfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+        Dim FieldCount As Integer = Fields.Count
+        Dim fc As Integer
+        Dim v As String = ""
+        outfile.WriteLine("")
+        ' The output file gets a readable copy, while v holds the text passed to
+        ' CreateProcedure. Both must be built in step.
+        outfile.Write("SELECT ")
+        v = v & "SELECT "
+        Dim fn As String
+        For fc = 1 To FieldCount Step 1
+            fn = Fields.LGField(fc - 1).FieldName
+            ' The last field gets no trailing comma.
+            If fc = FieldCount Then
+                outfile.Write(tn & "." & fn)
+                v = v & tn & "." & fn
+            Else
+                outfile.Write(tn & "." & fn & ", ")
+                v = v & tn & "." & fn & ", "
+            End If
+        Next
+        ' v uses vbCrLf while the file uses the writer's NewLine, so line breaks in the two
+        ' copies can differ.
+        v = v & vbCrLf & "FROM " & tn
+        outfile.Write(outfile.NewLine)
+        outfile.WriteLine("FROM " & tn)
+        outfile.WriteLine("")
+
+        CreateProcedure("sp" & tn & "GetAll", v)
+    End Sub
+
+#Region " Insert "
+
+    Protected Sub CreateStoredProcedureDelete(ByVal outfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+        Dim FieldCount As Integer = Fields.Count
+        Dim fc As Integer
+
+        Dim v As String = ""
+        ' The field list after DELETE follows Access's own SQL form, and the key is passed as
+        ' a parameter.
+        v = "DELETE "
+
+        outfile.WriteLine("")
+        outfile.Write("DELETE ")
+
+        Dim fn As String
+        For fc = 1 To FieldCount Step 1
+            fn = Fields.LGField(fc - 1).FieldName
+            If fc = FieldCount Then
+                outfile.Write(tn & "." & fn)
+                v = v & tn & "." & fn
+            Else
+                outfile.Write(tn & "." & fn & ", ")
+                v = v & tn & "." & fn & ", "
+            End If
+        Next
+        outfile.Write(outfile.NewLine)
+        outfile.WriteLine("FROM " & tn)
+        ' The bracketed, quoted key name matches no column, so Access treats it as the
+        ' parameter of the saved query.
+        v = v & vbCrLf & "FROM " & tn & vbCrLf & "WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
+        outfile.WriteLine("WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
+        outfile.WriteLine("")
+        CreateProcedure("sp" & tn & "Delete", v)
+
+
+    End Sub
+
+    Protected Sub CreateStoredProcedureInsert(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+        Dim valuecount As Integer = 0
+        Dim FieldCount As Integer = Fields.Count
+
+        Dim fc As Integer
+        Dim v As String = "INSERT INTO " & tn & " ("
+
+        Outputfile.Write("INSERT INTO " & tn & " (")
+        Dim fn As String
+        For fc = 1 To FieldCount Step 1
+            fn = Fields.LGField(fc - 1).FieldName
+            ' Identity fields are skipped because the database assigns their values.
+            If IsIdentityField(tn, fn) Then Continue For
+            If fc = FieldCount Then
+                v = v & fn & " )" & vbCrLf
+                Outputfile.WriteLine(fn & " )")
+            Else
+                Outputfile.Write(fn & ", ")
+                v = v & fn & ", "
+            End If
+        Next
+
+        Outputfile.Write("SELECT ")
+        v = v & "SELECT "
+        For fc = 1 To FieldCount Step 1
+            fn = Fields.LGField(fc - 1).FieldName
+            If IsIdentityField(tn, fn) Then Continue For
+            If fc = FieldCount Then
+                ' Each value comes from a bracketed parameter named after its field, so
+                ' callers supply one parameter per non-identity column.
+                v = v & "['" & fn & "'] AS " & fn & ";"
+                Outputfile.WriteLine("['" & fn & "'] AS " & fn & ";")
+            Else
+                Outputfile.Write("['" & fn & "'] AS " & fn & ", ")
+                v = v & "['" & fn & "'] AS " & fn & ", "
+            End If
+        Next
+
+        Outputfile.WriteLine("")
+        Outputfile.WriteLine("")
+        Outputfile.WriteLine("")
+        Outputfile.WriteLine("")
+
+        CreateProcedure("sp" & tn & "Insert", v)
+
+
+    End Sub
+
+#End Region
+
+#Region " Update "
+
+    Protected Sub CreateStoredProcedureUpdate(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+        Dim valuecount As Integer = 0
+        Dim FieldCount As Integer = Fields.Count
+
+        Dim fc As Integer
+        Dim v As String = "UPDATE " & tn & " SET "
+        OutputFile.Write("UPDATE " & tn & " SET ")
+        Dim fn As String
+        For fc = 1 To FieldCount Step 1
+            fn = Fields.LGField(fc - 1).FieldName
+
+            ' Identity fields are never set, so the primary key is only written here if it is
+            ' not an identity field.
+            If IsIdentityField(tn, fn) Then Continue For
+
+            If fc = FieldCount Then
+                OutputFile.Write(tn & "." & fn & " = ['" & fn & "']")
+                OutputFile.Write(OutputFile.NewLine)
+                v = v & tn & "." & fn & " = ['" & fn & "']" & vbCrLf
+            Else
+                OutputFile.Write(tn & "." & fn & " = ['" & fn & "'], ")
+                v = v & tn & "." & fn & " = ['" & fn & "'], "
+            End If
+        Next
+        OutputFile.WriteLine("WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
+        v = v & "WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
+        OutputFile.WriteLine("")
+        OutputFile.WriteLine("")
+
+        CreateProcedure("sp" & tn & "Update", v)
+
+
+    End Sub
+
+#End Region
+
+#Region " Select "
+
+    Protected Sub CreateStoredProcedureSelect(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+        Dim FieldCount As Integer = Fields.Count
+        Dim fc As Integer
+        Dim v As String = ""
+        v = v & "SELECT "
+        OutputFile.WriteLine("")
+        OutputFile.Write("SELECT ")
+
+        Dim fn As String
+
+        For fc = 1 To FieldCount Step 1
+            fn = Fields.LGField(fc - 1).FieldName
+            If fc = FieldCount Then
+                OutputFile.Write(tn & "." & fn)
+                v = v + tn & "." & fn
+            Else
+                OutputFile.Write(tn & "." & fn & ", ")
+                v = v + tn & "." & fn & ", "
+            End If
+        Next
+        ' The key filter uses the same bracketed parameter form as Delete and Update.
+        OutputFile.Write(OutputFile.NewLine)
+        v = v & vbCrLf & "FROM " & tn & " "
+        OutputFile.WriteLine("FROM " & tn)
+        OutputFile.WriteLine("WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
+        v = v & "WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
+        OutputFile.WriteLine("")
+
+        CreateProcedure("sp" & tn & "Select", v)
+
+    End Sub
+
+#End Region
+
+#Region " Select By Foreign Key "
+
+    Protected Sub CreateStoredProcedureFKs(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+        Dim fkeycount As Integer = 0
+        Dim valuecount As Integer = 0
+        Dim FieldCount As Integer = Fields.Count
+        Dim Tables As New DataTable
+        Dim fc As Integer
+        Dim v As String = ""
+        Tables = GetForeignKeys(tn)
+
+        ' When the table has no foreign keys, nothing is written to the output file at all.
+        If Tables.Rows.Count = 0 Then
+            Exit Sub
+        End If
+
+        Outputfile.WriteLine("")
+
+        ' Builds one saved query per foreign key row, named after the referenced key column,
+        ' and writes a matching copy to the output file.
+        While fkeycount < Tables.Rows.Count
+
+            Outputfile.Write("SELECT ")
+            v = v & "SELECT "
+
+            Dim fn As String
+
+            For fc = 1 To FieldCount Step 1
+                fn = Fields.LGField(fc - 1).FieldName
+                If fc = FieldCount Then
+                    Outputfile.Write(tn & "." & fn)
+                    v = v & tn & "." & fn
+                Else
+                    Outputfile.Write(tn & "." & fn & ", ")
+                    v = v & tn & "." & fn & ", "
+                End If
+            Next
+            v = v & vbCrLf
+            Outputfile.Write(Outputfile.NewLine)
+            Outputfile.WriteLine("FROM " & tn)
+            v = v & "FROM " & tn & " WHERE (((" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & "']));"
+            v = v & vbCrLf
+
+            CreateProcedure("sp" & tn & "GetBy" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME"), v)
+
+            Outputfile.WriteLine("WHERE (((" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & "']));")
+            Outputfile.WriteLine("")
+            fkeycount = fkeycount + 1
+        End While
+
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' The generators run in this order, which fixes the order of the statements in the output
+    ''' file. Fields and key are fetched again for each one.
+    ''' </summary>
+    Public Sub CreateStoredProcedures(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String, ByVal AutoInsert As Boolean, ByVal FalseErase As Boolean, ByVal FalseEraseField As String) Implements LGInterfaces.ILGSQLPlugin.CreateStoredProcedures
+
+
+        CreateStoredProcedureGetAll(outfile, GetFields(TableName), TableName, GetPrimaryKey(TableName))
+
+        CreateStoredProcedureDelete(outfile, GetFields(TableName), TableName, GetPrimaryKey(TableName))
+
+        CreateStoredProcedureInsert(outfile, GetFields(TableName), TableName, GetPrimaryKey(TableName))
+
+        CreateStoredProcedureUpdate(outfile, GetFields(TableName), TableName, GetPrimaryKey(TableName))
+
+        CreateStoredProcedureSelect(outfile, GetFields(TableName), TableName, GetPrimaryKey(TableName))
+
+        CreateStoredProcedureFKs(outfile, GetFields(TableName), TableName, GetPrimaryKey(TableName))
+
+
+    End Sub
+
+    Protected Function GetForeignKeys(ByVal TableName As String) As DataTable
+        Dim schemaTable As New DataTable
+        Dim schemaTable2 As New DataTable
+        ' With all restrictions Nothing, every foreign key in the database is returned, and
+        ' the rows are filtered here.
+        schemaTable = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Foreign_Keys, _
+               New Object() {Nothing, Nothing, Nothing, Nothing})
+
+        ' Column names are copied without underscores; CreateStoredProcedureFKs reads
+        ' PKCOLUMN_NAME from this table.
+        schemaTable2.Columns.Add("PKTABLE_NAME")
+        schemaTable2.Columns.Add("PKCOLUMN_NAME")
+        schemaTable2.Columns.Add("FKTABLE_NAME")
+        schemaTable2.Columns.Add("FKCOLUMN_NAME")
+        For Each fkrow As DataRow In schemaTable.Rows
+            ' The table name match is exact and case sensitive. Only the argument is trimmed,
+            ' not the schema value.
+            If CStr(fkrow.Item("FK_TABLE_NAME")).ToString = TableName.Trim Then
+                Dim newFK As DataRow = schemaTable2.NewRow
+                newFK.Item("PKTABLE_NAME") = fkrow.Item("PK_TABLE_NAME")
+                newFK.Item("PKCOLUMN_NAME") = fkrow.Item("PK_COLUMN_NAME")
+                newFK.Item("FKTABLE_NAME") = fkrow.Item("FK_TABLE_NAME")
+                newFK.Item("FKCOLUMN_NAME") = fkrow.Item("FK_COLUMN_NAME")
+                schemaTable2.Rows.Add(newFK)
+            End If
+        Next
+
+        Return schemaTable2
+
+    End Function
+
+#Region " Connection string "
+
+    Private Function GetConnectionString() As String
+        Dim TmpConnString As String = ""
+        ' The file name is read again from the options text box, so the connection always uses
+        ' what the box holds right now.
+        For Each ctrl As Control In m_OptionsControl.Controls
+            If ctrl.Name = "MSAccessPluginTextBox1" Then
+                m_DatabaseFileName = CType(ctrl, TextBox).Text
+            End If
+        Next
+
+        ' The path is wrapped in quotes so spaces or semicolons in it do not break the
+        ' connection string.
+        TmpConnString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Chr(34) & m_DatabaseFileName & Chr(34)
+
+        Return TmpConnString
+    End Function
+
+    ''' <summary>
+    ''' Returns a connection that has not been opened; callers must open and close it.
+    ''' </summary>
+    Private Function GetConnection() As OleDbConnection
+
+        GetConnection = New OleDbConnection
+        GetConnection.ConnectionString = GetConnectionString()
+
+    End Function
+
+#End Region
+
+#End Region
+
+End Class
