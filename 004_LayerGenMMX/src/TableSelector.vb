@@ -118,7 +118,7 @@ Public Class TableSelector
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
 
         m_ReturnCode = ReturnCodes.Cancel
-        Hide()
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
 
     End Sub
 
@@ -148,8 +148,9 @@ Public Class TableSelector
 
         Next
 
-        ' Hide leaves the form and its results in place for the caller to read.
-        Hide()
+        ' Ending the dialog through DialogResult leaves the form and its results in place for the
+        ' caller to read, and gives the owner back its input.
+        Me.DialogResult = Windows.Forms.DialogResult.OK
 
     End Sub
 
