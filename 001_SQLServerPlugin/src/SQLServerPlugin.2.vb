@@ -8,7 +8,7 @@ Partial Public Class SQLServerPlugin
 
 #Region "Data Specific Routines"
 	'This routine creates the delete sub for the table
-	Public Function DataWriteDeleteSub(ByVal outfile As StreamWriter, ByVal TableName As String) As Boolean Implements LGInterfaces.ILGSQLPlugin.DataWriteDeleteSub
+	Public Function DataWriteDeleteSub(ByVal outfile As StreamWriter, ByVal TableName As String) As Boolean Implements LGInterfaces.ILGCSPlugin.DataWriteDeleteSub
 		Dim FalseEraseFieldName As String
 
 		' This writes out the false delete routine if requested
@@ -166,7 +166,7 @@ Partial Public Class SQLServerPlugin
     End Function
 
     'This routine creates the save sub for the tables
-    Public Sub DataWriteSaveSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGSQLPlugin.DataWriteSaveSub
+    Public Sub DataWriteSaveSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteSaveSub
         Dim ThereIsAPK As Boolean
         Dim flds As LGInterfaces.LGFieldCollection
         Dim fld As LGInterfaces.LGField
@@ -258,8 +258,8 @@ Partial Public Class SQLServerPlugin
             ' the stored value is unchanged.
             If (fld.FieldType = OleDb.OleDbType.Integer) Or (fld.FieldType = OleDb.OleDbType.Boolean) Then
                 ' This relies on the DotNetVersions enum being ordered by release. default(T) is
-                ' used only from NET20 on; earlier targets get the literal 0 or false.
-                If m_dotNetVersion >= LGInterfaces.DotNetVersions.NET20 Then
+                ' used only from dotNet20 on; earlier targets get the literal 0 or false.
+                If m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20 Then
                     outfile.WriteLine("			if (this.m_" & fld.FieldName & " != default(" & GetCSType(fld.FieldType) & ")) {")
                 Else
                     If fld.FieldType = OleDb.OleDbType.Integer Then
@@ -370,7 +370,7 @@ SaveSkipCode:
 
     'This routine creates the special getbyxx routines that are usually at the top
     'of the data class
-    Public Sub DataWriteGetBySubs(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGSQLPlugin.DataWriteGetBySubs
+    Public Sub DataWriteGetBySubs(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetBySubs
         Dim fks As DataTable
         Dim NewRow As DataRow
 
@@ -436,7 +436,7 @@ SaveSkipCode:
     End Sub
 
     'This routine creates the special getAll() sub
-    Public Sub DataWriteGetAllSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGSQLPlugin.DataWriteGetAllSub
+    Public Sub DataWriteGetAllSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetAllSub
         ' This subroutine should write out a block of code that returns ALL the records
         ' from the TableName table.
 

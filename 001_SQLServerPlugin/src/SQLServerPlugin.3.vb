@@ -14,7 +14,7 @@ Partial Public Class SQLServerPlugin
     '''<summary>Writes the Custom query sub into the class</summary>
     Public Sub DataWriteCustomQuerySub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements ILGCSPlugin.DataWriteCustomQuerySub
         'Custom queries
-        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet2_0) And (Me.NewFileOnPartial) Then
+        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20) And (Me.NewFileOnPartial) Then
             ' Partial classes need C# 2.0 or later. The partial header is written only when
             ' the target is 2.0 or later and the custom queries go into their own file.
             WritePartialClassHeaderCS(outfile, TableName)
@@ -111,7 +111,7 @@ Partial Public Class SQLServerPlugin
         ' ConfigurationManager.ConnectionStrings exists only from .NET 2.0. Earlier targets
         ' get the ConfigurationSettings.AppSettings form instead. Both use the entry name
         ' SQLServer.
-        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet2_0) Then
+        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20) Then
             If (m_EncryptedConnectionString) Then
                 outfile.WriteLine("			// return enc.Decrypt(System.Configuration.ConfigurationManager.ConnectionStrings[""SQLServer""].ConnectionString,""SecretKeyPlaceholder"";")
             Else
@@ -211,8 +211,8 @@ Partial Public Class SQLServerPlugin
         ' is "Customers Class" and the class name is SafeCSName("Customers").
         outfile.WriteLine("#region """ & TableName & "s Class""")
         outfile.WriteLine("[Serializable()]")
-        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet2_0) Then
-            If (m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet4_0) Then
+        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20) Then
+            If (m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet40) Then
                 ' From .NET 4.0 the collection also implements the generic IEnumerable of the
                 ' business type, so LINQ queries can use it without a Cast call.
                 outfile.WriteLine("public partial class " & SafeCSName(TableName & "s") & " : CollectionBase, System.Collections.Generic.IEnumerable<BusinessLayer." & TableName & ">")
@@ -224,7 +224,7 @@ Partial Public Class SQLServerPlugin
         End If
         outfile.WriteLine("{")
         outfile.WriteLine("")
-        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet4_0) Then
+        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet40) Then
             'Add IEnumerable interface support
             outfile.WriteLine("#region ""LINQ implementation""")
             ' The new keyword hides the non-generic GetEnumerator inherited from
@@ -470,7 +470,7 @@ Partial Public Class SQLServerPlugin
         ' For .NET 2.0 and later the collection is declared partial, so it can be spread
         ' across files. Serialize only decides whether the [Serializable()] attribute is
         ' written.
-        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet2_0) Then
+        If (m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20) Then
             If Serialize Then
                 OutFile.WriteLine("[Serializable()]")
                 OutFile.WriteLine("public partial class " & SafeCSName(TableName & "s"))

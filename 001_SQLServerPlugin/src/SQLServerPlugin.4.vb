@@ -6,42 +6,8 @@ Imports System.Data.OleDb
 Partial Public Class SQLServerPlugin
     Implements ILGSQLPlugin, ILGCSPlugin, ILGVBPlugin
 
-    Private Property SQLAuthRB As RadioButton
-    Private Property WindowsAuthRB As RadioButton
-
 #Region "Common Functions"
 
-    Private Function IsCSKeyWord(ByVal keyword As String) As Boolean
-        'Keywords reserved
-        Dim tmpKeyword = LCase(keyword)
-        ' The name is lowercased first, so the check ignores case. For example, "Class" and
-        ' "CLASS" both return True. Contextual words such as partial, where, yield, orderby and
-        ' value are included as well.
-        If tmpKeyword = "abstract" Or tmpKeyword = "new" Or tmpKeyword = "event" Or tmpKeyword = "struct" Or _
-            tmpKeyword = "as" Or tmpKeyword = "explicit" Or tmpKeyword = "null" Or tmpKeyword = "switch" Or _
-            tmpKeyword = "base" Or tmpKeyword = "extern" Or tmpKeyword = "object" Or tmpKeyword = "this" Or _
-            tmpKeyword = "bool" Or tmpKeyword = "false" Or tmpKeyword = "operator" Or tmpKeyword = "throw" Or _
-            tmpKeyword = "break" Or tmpKeyword = "finally" Or tmpKeyword = "out" Or tmpKeyword = "true" Or _
-            tmpKeyword = "byte" Or tmpKeyword = "fixed" Or tmpKeyword = "override" Or tmpKeyword = "try" Or _
-            tmpKeyword = "case" Or tmpKeyword = "float" Or tmpKeyword = "params" Or tmpKeyword = "typeof" Or _
-            tmpKeyword = "catch" Or tmpKeyword = "for" Or tmpKeyword = "private" Or tmpKeyword = "uint" Or _
-            tmpKeyword = "char" Or tmpKeyword = "foreach" Or tmpKeyword = "protected" Or tmpKeyword = "ulong" Or _
-            tmpKeyword = "checked" Or tmpKeyword = "goto" Or tmpKeyword = "public" Or tmpKeyword = "unchecked" Or _
-            tmpKeyword = "class" Or tmpKeyword = "if" Or tmpKeyword = "readonly" Or tmpKeyword = "unsafe" Or _
-            tmpKeyword = "const" Or tmpKeyword = "implicit" Or tmpKeyword = "ref" Or tmpKeyword = "ushort" Or _
-            tmpKeyword = "continue" Or tmpKeyword = "in" Or tmpKeyword = "return" Or tmpKeyword = "using" Or _
-            tmpKeyword = "int" Or tmpKeyword = "decimal" Or tmpKeyword = "sbyte" Or tmpKeyword = "virtual" Or _
-            tmpKeyword = "default" Or tmpKeyword = "interface" Or tmpKeyword = "sealed" Or tmpKeyword = "volatile" Or _
-            tmpKeyword = "delegate" Or tmpKeyword = "internal" Or tmpKeyword = "short" Or tmpKeyword = "void" Or _
-            tmpKeyword = "do" Or tmpKeyword = "is" Or tmpKeyword = "sizeof" Or tmpKeyword = "while" Or _
-            tmpKeyword = "double" Or tmpKeyword = "lock" Or tmpKeyword = "stackalloc" Or tmpKeyword = "else" Or _
-            tmpKeyword = "long" Or tmpKeyword = "static" Or tmpKeyword = "enum" Or tmpKeyword = "namespace" Or _
-            tmpKeyword = "string" Or tmpKeyword = "partial" Or tmpKeyword = "where" Or tmpKeyword = "yield" Or _
-            tmpKeyword = "orderby" Or tmpKeyword = "value" Then
-            Return True
-        End If
-        Return False
-    End Function
     Protected Function GetVBType(ByVal SQLType As String) As String
         ' A SQL type name is first turned into an OleDbType, so both overloads share one mapping.
         Return GetVBType(GetOLEType(SQLType))
@@ -166,13 +132,13 @@ Partial Public Class SQLServerPlugin
 
 #Region "ILGPlugins"
 
-    Public ReadOnly Property LGTargetVersion() As String Implements ILGSQLPlugin.LGTargetVersion, ILGCSPlugin.LGTargetVersion, ILGVBPlugin.LGTargetVersion
+    Public ReadOnly Property LGTargetVersion() As String Implements ILGSQLPlugin.LGTargetVersion
         Get
             Return "1.00"
         End Get
     End Property
 
-    Public Property DotNetTargetVersion() As DotNetVersions Implements ILGSQLPlugin.DotNetTargetVersion, ILGCSPlugin.DotNetTargetVersion, ILGVBPlugin.DotNetTargetVersion
+    Public Property DotNetTargetVersion() As DotNetVersions Implements ILGSQLPlugin.DotNetTargetVersion
         Get
             Return m_dotNetVersion
         End Get
@@ -180,19 +146,19 @@ Partial Public Class SQLServerPlugin
             m_dotNetVersion = value
         End Set
     End Property
-    Public ReadOnly Property PluginName() As String Implements ILGSQLPlugin.PluginName, ILGCSPlugin.PluginName, ILGVBPlugin.PluginName
+    Public ReadOnly Property PluginName() As String Implements ILGSQLPlugin.PluginName
         Get
             Return "SQL Server 2000/2005/2008 Plugin"
         End Get
     End Property
 
-    Public ReadOnly Property PluginVersion() As String Implements ILGSQLPlugin.PluginVersion, ILGCSPlugin.PluginVersion, ILGVBPlugin.PluginVersion
+    Public ReadOnly Property PluginVersion() As String Implements ILGSQLPlugin.PluginVersion
         Get
             Return "1.00"
         End Get
     End Property
 
-    Public ReadOnly Property FriendlyName() As String Implements ILGSQLPlugin.FriendlyName, ILGCSPlugin.FriendlyName, ILGVBPlugin.FriendlyName
+    Public ReadOnly Property FriendlyName() As String Implements ILGSQLPlugin.FriendlyName
         Get
             Return "SQL Server Plugin"
         End Get
@@ -219,13 +185,13 @@ Partial Public Class SQLServerPlugin
             End If
         End Get
     End Property
-    Public Sub LGInitialize() Implements ILGSQLPlugin.LGInitialize, ILGCSPlugin.LGInitialize, ILGVBPlugin.LGInitialize
+    Public Sub LGInitialize() Implements ILGSQLPlugin.LGInitialize
         ' SQL auth is assumed until CreateLayersButtonPressed reads the radio button.
         m_SQLAuthChecked = True
 
         AddGUIElements()
     End Sub
-    Public Sub LGDestroy() Implements ILGSQLPlugin.LGDestroy, ILGCSPlugin.LGDestroy, ILGVBPlugin.LGDestroy
+    Public Sub LGDestroy() Implements ILGSQLPlugin.LGDestroy
         ' Each setting is written from the text box found by its name. The four names here must
         ' match those read in PluginSelected and CreateLayersButtonPressed.
         RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Server", _
@@ -245,7 +211,7 @@ Partial Public Class SQLServerPlugin
             RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "SqlAuth", "False")
         End If
     End Sub
-    Public Sub PluginSelected() Implements ILGSQLPlugin.PluginSelected, ILGCSPlugin.PluginSelected, ILGVBPlugin.PluginSelected
+    Public Sub PluginSelected() Implements ILGSQLPlugin.PluginSelected
         ' The GUI elements are added before the named text boxes below are looked up and filled.
         AddGUIElements()
 
@@ -269,6 +235,45 @@ Partial Public Class SQLServerPlugin
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Puts the server, user, password and database boxes and the two authentication choices on
+    ''' the host's panel, under the names the other members look them up by.
+    ''' </summary>
+    Private Sub AddGUIElements()
+        Dim captions() As String = {"Server:", "User Name:", "Password:", "Database:"}
+        For i As Integer = 0 To 3
+            Dim lbl As New Label
+            lbl.Text = captions(i)
+            lbl.Location = New System.Drawing.Point(4, 7 + i * 24)
+            lbl.Size = New System.Drawing.Size(76, 16)
+            lbl.BackColor = System.Drawing.Color.Transparent
+            m_OptionsControl.Controls.Add(lbl)
+            Dim txt As New TextBox
+            txt.Name = "SQLServerPluginTextBox" & (i + 1)
+            txt.Location = New System.Drawing.Point(84, 4 + i * 24)
+            txt.Size = New System.Drawing.Size(196, 20)
+            txt.UseSystemPasswordChar = (i = 2)
+            m_OptionsControl.Controls.Add(txt)
+        Next
+        SQLAuthRB.Name = "SQLServerPluginRadioButton1"
+        SQLAuthRB.Text = "SQL Server Authentication"
+        SQLAuthRB.Location = New System.Drawing.Point(4, 100)
+        SQLAuthRB.Size = New System.Drawing.Size(150, 24)
+        WindowsAuthRB.Name = "SQLServerPluginRadioButton2"
+        WindowsAuthRB.Text = "Windows Authentication"
+        WindowsAuthRB.Location = New System.Drawing.Point(156, 100)
+        WindowsAuthRB.Size = New System.Drawing.Size(128, 24)
+        m_OptionsControl.Controls.Add(SQLAuthRB)
+        m_OptionsControl.Controls.Add(WindowsAuthRB)
+    End Sub
+
+    ''' <summary>
+    ''' The control on the options panel with the given name, or Nothing.
+    ''' </summary>
+    Private Function FetchControl(ByVal name As String) As Control
+        Return m_OptionsControl.Controls(name)
+    End Function
 
 #End Region
 
@@ -372,7 +377,7 @@ Partial Public Class SQLServerPlugin
         Return retVal
     End Function
 
-    Public Sub CreateLayersButtonPressed() Implements ILGCSPlugin.CreateLayersButtonPressed, ILGVBPlugin.CreateLayersButtonPressed
+    Public Sub CreateLayersButtonPressed() Implements ILGSQLPlugin.CreateLayersButtonPressed
         ' Only direct children of the options control are searched. Any field whose control is not
         ' found keeps its previous value, which may be Nothing.
         For Each ctl As Control In m_OptionsControl.Controls

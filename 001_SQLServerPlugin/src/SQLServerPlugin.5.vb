@@ -41,7 +41,7 @@ Partial Public Class SQLServerPlugin
     ''' QUOTED_IDENTIFIER and ANSI_NULLS settings that connection has, not the OFF values the
     ''' script sets.
     ''' </summary>
-    Public Sub CreateStoredProcedures(ByVal outfile As StreamWriter, ByVal TableName As String, ByVal AutoInsert As Boolean, ByVal FalseErase As Boolean, ByVal FalseEraseField As String)
+    Public Sub CreateStoredProcedures(ByVal outfile As StreamWriter, ByVal TableName As String, ByVal AutoInsert As Boolean, ByVal FalseErase As Boolean, ByVal FalseEraseField As String) Implements ILGSQLPlugin.CreateStoredProcedures
         Dim AutoIns As String = ""
 
         ' When the table has no primary key, pk is Nothing. The select-by-key and delete

@@ -196,7 +196,7 @@ Partial Public Class SQLServerPlugin
         End If
     End Function
 
-    Public Function GetFields(ByVal Table As LGTable) As LGFieldCollection Implements LGInterfaces.ILGSQLPlugin.GetFields
+    Public Function GetFields(ByVal Table As LGTable) As LGFieldCollection
         Return GetFields(Table.TableName)
     End Function
 
@@ -221,7 +221,7 @@ Partial Public Class SQLServerPlugin
 
     End Sub
 
-    Public Function GetFieldDescription(ByVal TableName As String, ByVal FieldName As String) As String Implements LGInterfaces.ILGSQLPlugin.GetFieldDescription
+    Public Function GetFieldDescription(ByVal TableName As String, ByVal FieldName As String) As String
         Dim cmd As New SqlCommand
         Dim Table As DataTable = Nothing
         Dim ds As New DataSet
@@ -253,7 +253,7 @@ Partial Public Class SQLServerPlugin
         Return CType(ds.Tables(0).Rows(0).Item("value"), String)
     End Function
 
-    Public Function IsComputedField(ByVal TableName As String, ByVal FieldName As String) As Boolean Implements LGInterfaces.ILGSQLPlugin.IsComputedField
+    Public Function IsComputedField(ByVal TableName As String, ByVal FieldName As String) As Boolean
         Dim cmd As New SqlCommand
         Dim Table As DataTable = Nothing
         Dim ds As New DataSet
@@ -284,7 +284,7 @@ Partial Public Class SQLServerPlugin
 
     End Function
 
-    Public Function GetFields(ByVal TableName As String) As LGFieldCollection Implements LGInterfaces.ILGSQLPlugin.GetFields
+    Public Function GetFields(ByVal TableName As String) As LGFieldCollection
         Dim cmd As New SqlCommand
         Dim Table As DataTable = Nothing
         Dim ds As New DataSet
@@ -493,6 +493,14 @@ Partial Public Class SQLServerPlugin
     End Function
 
 
+    Private Enum ProcedureTypes
+        Insert = 1
+        Delete = 2
+        Update = 3
+        [Select] = 4
+        GetAll = 5
+    End Enum
+
     Private Function GetStoredProcedureName(ByVal TableName As String, ByVal ProcedueType As ProcedureTypes) As String
         ' ProperCase gives "ORDERS" the name "spOrdersSelect" for Select. Any procedure type other
         ' than the four tested here produces the Update name.
@@ -509,7 +517,7 @@ Partial Public Class SQLServerPlugin
         End If
     End Function
 
-    Public ReadOnly Property NewFileOnPartial() As Boolean Implements LGInterfaces.ILGVBPlugin.NewFileOnPartial
+    Public ReadOnly Property ILGVBPlugin_NewFileOnPartial() As Boolean Implements LGInterfaces.ILGVBPlugin.NewFileOnPartial
         Get
             ' Partial class output is written to its own file.
             Return True
@@ -517,27 +525,27 @@ Partial Public Class SQLServerPlugin
     End Property
 
     'Unsupported Properties from VB
-    Private WriteOnly Property SuppressComments() As Boolean Implements LGInterfaces.ILGVBPlugin.SuppressComments
+    Private WriteOnly Property ILGVBPlugin_SuppressComments() As Boolean Implements LGInterfaces.ILGVBPlugin.SuppressComments
         Set(ByVal Value As Boolean)
             m_SuppressComments = Value
         End Set
     End Property
-    Private WriteOnly Property Encryption() As Boolean Implements LGInterfaces.ILGVBPlugin.Encryption
+    Private WriteOnly Property ILGVBPlugin_Encryption() As Boolean Implements LGInterfaces.ILGVBPlugin.Encryption
         Set(ByVal Value As Boolean)
             m_Encryption = Value
         End Set
     End Property
-    Private WriteOnly Property FalseErase() As Boolean Implements LGInterfaces.ILGVBPlugin.FalseErase
+    Private WriteOnly Property ILGVBPlugin_FalseErase() As Boolean Implements LGInterfaces.ILGVBPlugin.FalseErase
         Set(ByVal Value As Boolean)
             m_FalseErase = Value
         End Set
     End Property
-    Private WriteOnly Property FalseEraseField() As String Implements LGInterfaces.ILGVBPlugin.FalseEraseField
+    Private WriteOnly Property ILGVBPlugin_FalseEraseField() As String Implements LGInterfaces.ILGVBPlugin.FalseEraseField
         Set(ByVal Value As String)
             m_FalseEraseField = Value
         End Set
     End Property
-    Private WriteOnly Property EncryptedConnectionString() As Boolean Implements LGInterfaces.ILGVBPlugin.EncryptedConnectionString
+    Private WriteOnly Property ILGVBPlugin_EncryptedConnectionString() As Boolean Implements LGInterfaces.ILGVBPlugin.EncryptedConnectionString
         Set(ByVal Value As Boolean)
             m_EncryptedConnectionString = Value
         End Set

@@ -53,7 +53,7 @@ Partial Public Class SQLServerPlugin
 		End If
 		' Partial classes exist only from .NET Framework 2.0 on, so earlier targets get a plain
 		' class. This test relies on DotNetVersions ranking later frameworks higher.
-		If (m_dotNetVersion >= DotNetVersions.Framework20) Then
+		If (m_dotNetVersion >= DotNetVersions.dotNet20) Then
 			OutFile.WriteLine("<Serializable()> Partial Public Class " & SafeVBName(TableName))
 		Else
 			OutFile.WriteLine("<Serializable()> Public Class " & SafeVBName(TableName))
@@ -65,7 +65,7 @@ Partial Public Class SQLServerPlugin
 	''' The interface members are Private and only forward to the public VB methods, so the writers
 	''' can be called through ILGVBPlugin or directly.
 	''' </summary>
-	Private Sub DataWriteHeader(ByVal OutFile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteHeader
+	Private Sub ILGVBPlugin_DataWriteHeader(ByVal OutFile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteHeader
 		DataWriteHeaderVB(OutFile, TableName)
 	End Sub
 
@@ -131,7 +131,7 @@ Partial Public Class SQLServerPlugin
 		outfile.WriteLine("")
 	End Sub
 
-	Private Sub DataWriteInstanceVariables(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteInstanceVariables
+	Private Sub ILGVBPlugin_DataWriteInstanceVariables(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteInstanceVariables
 		DataWriteInstanceVariablesVB(outfile, TableName)
 	End Sub
 
@@ -217,7 +217,7 @@ Partial Public Class SQLServerPlugin
 		outfile.WriteLine("")
 	End Sub
 
-	Private Sub DataWriteConstructors(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteConstructors
+	Private Sub ILGVBPlugin_DataWriteConstructors(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteConstructors
 		DataWriteConstructorsVB(outfile, TableName)
 	End Sub
 
@@ -339,7 +339,7 @@ Partial Public Class SQLServerPlugin
 
 	End Sub
 
-	Private Sub DataWriteProperties(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteProperties
+	Private Sub ILGVBPlugin_DataWriteProperties(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteProperties
 		DataWritePropertiesVB(outfile, TableName)
 	End Sub
 
@@ -378,7 +378,7 @@ Partial Public Class SQLServerPlugin
 		outfile.WriteLine("")
 	End Sub
 
-	Private Sub DataWriteConnectStringRoutines(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteConnectStringRoutines
+	Private Sub ILGVBPlugin_DataWriteConnectStringRoutines(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteConnectStringRoutines
 		DataWriteConnectStringRoutinesVB(outfile, TableName)
 	End Sub
 
@@ -418,7 +418,7 @@ Partial Public Class SQLServerPlugin
 		outfile.WriteLine("")
 	End Sub
 
-	Private Sub DataWriteCopySub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteCopySub
+	Private Sub ILGVBPlugin_DataWriteCopySub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteCopySub
 		DataWriteCopySubVB(outfile, TableName)
 	End Sub
 
@@ -472,7 +472,7 @@ Partial Public Class SQLServerPlugin
 	End Sub
 
 
-	Private Sub DataWriteFillSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteFillSub
+	Private Sub ILGVBPlugin_DataWriteFillSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteFillSub
 		DataWriteFillSubVB(outfile, TableName)
 	End Sub
 
@@ -572,7 +572,7 @@ Partial Public Class SQLServerPlugin
 
 	End Sub
 
-	Private Sub DataWriteGetSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteGetSub
+	Private Sub ILGVBPlugin_DataWriteGetSub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteGetSub
 		DataWriteGetSubVB(outfile, TableName)
 	End Sub
 #End Region

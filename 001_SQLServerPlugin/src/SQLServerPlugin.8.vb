@@ -541,4 +541,362 @@ nexit:
         outfile.WriteLine("")
     End Sub
 #End Region
+#Region "VB Footer, Universal and Business Layer Writers"
+    Public Sub DataWriteFooterVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.DataWriteFooter
+        outfile.WriteLine("End Class")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("End Namespace")
+    End Sub
+
+    Public Sub DataCreateUniversalFileVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.DataCreateUniversalFile
+        outfile.WriteLine("Namespace DataLayer")
+        outfile.WriteLine(vbTab & "Public Class Universal")
+        outfile.WriteLine(vbTab & vbTab & "Public Shared Function GetConnectionString() As String")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "' TODO: Need to decide on some kind of connection string method")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "' It may not be the best idea to have your connection string exposed right here unencrypted")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "' If this is going to be an ASP.NET application, your connection string should")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "' be in your web config file")
+        If m_EncryptedConnectionString Then
+            Dim myEnc As New Encryption64
+            outfile.WriteLine(vbTab & vbTab & vbTab & "Dim enc As New Encryption64")
+            outfile.WriteLine(vbTab & vbTab & vbTab & "Return enc.Decrypt(""" & FixVBQuotes(myEnc.Encrypt(Me.GetConnectionString, "SecretKeyPlaceholder")) & """,""SecretKeyPlaceholder"")")
+        Else
+            outfile.WriteLine(vbTab & vbTab & vbTab & "Return """ & FixVBQuotes(Me.GetConnectionString) & """")
+        End If
+        outfile.WriteLine(vbTab & vbTab & vbTab & "' If this is an ASP.NET application, comment the line above and uncomment")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "' the line below. The line below will pull the connection string from the web.config file")
+        If m_dotNetVersion >= DotNetVersions.dotNet20 Then
+            If m_EncryptedConnectionString Then
+                outfile.WriteLine(vbTab & vbTab & vbTab & "' Return enc.Decrypt(System.Configuration.ConfigurationManager.ConnectionStrings(""SQLServer"").ConnectionString,""SecretKeyPlaceholder"")")
+            Else
+                outfile.WriteLine(vbTab & vbTab & vbTab & "' Return System.Configuration.ConfigurationManager.ConnectionStrings(""SQLServer"").ConnectionString")
+            End If
+        Else
+            If m_EncryptedConnectionString Then
+                outfile.WriteLine(vbTab & vbTab & vbTab & "' Return enc.Decrypt(ConfigurationSettings.AppSettings(""SQLServer""),""SecretKeyPlaceholder"")")
+            Else
+                outfile.WriteLine(vbTab & vbTab & vbTab & "' Return ConfigurationSettings.AppSettings(""SQLServer"")")
+            End If
+        End If
+        outfile.WriteLine(vbTab & vbTab & "End Function")
+        outfile.WriteLine(vbTab & "End Class")
+        outfile.WriteLine("End Namespace")
+    End Sub
+
+    Public Sub BusinessWriteHeaderVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteHeader
+        outfile.WriteLine("Option Strict On")
+        outfile.WriteLine("Option Explicit On")
+        outfile.WriteLine("")
+        outfile.WriteLine("Imports Microsoft.VisualBasic")
+        outfile.WriteLine("Imports System")
+        outfile.WriteLine("Imports System.Data")
+        outfile.WriteLine("")
+        outfile.WriteLine("Namespace BusinessLayer")
+        outfile.WriteLine("")
+        outfile.WriteLine("#Region """ & SafeVBName(TableName) & " Class""")
+        outfile.WriteLine("<Serializable()> Public Class " & SafeVBName(TableName))
+        outfile.WriteLine("    Inherits DataLayer." & SafeVBName(TableName))
+        outfile.WriteLine("    Implements BusinessLayer.IBusiness")
+        outfile.WriteLine("")
+    End Sub
+
+    Public Sub BusinessWriteConstructorsVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteConstructors
+        outfile.WriteLine("#Region ""Constructors""")
+        outfile.WriteLine(vbTab & "Public Sub New()")
+        outfile.WriteLine(vbTab & vbTab & "MyBase.New()")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("")
+        If Not IsView(TableName) Then
+            outfile.WriteLine(vbTab & "Public Sub New(ByVal pkPrimaryKey As " & GetVBType(GetPrimaryKeyType(TableName)) & ")")
+            outfile.WriteLine(vbTab & vbTab & "MyBase.New(pkPrimaryKey)")
+            outfile.WriteLine(vbTab & "End Sub")
+            outfile.WriteLine("")
+        End If
+        outfile.WriteLine(vbTab & "Public Sub New(ByVal dtrRow As DataRow)")
+        outfile.WriteLine(vbTab & vbTab & "MyBase.New(dtrRow)")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+    End Sub
+
+    Public Sub BusinessWriteImplementationVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteImplementation
+        outfile.WriteLine("#Region ""Interface Implementation""")
+        outfile.WriteLine(vbTab & "Public Sub Rollback() Implements IBusiness.Rollback")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "Public Sub Validate() Implements IBusiness.Validate")
+        outfile.WriteLine(vbTab & vbTab & "' TODO: Write your own validation code")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+    End Sub
+
+    Public Sub BusinessWriteFooterVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteFooter
+        outfile.WriteLine("End Class")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+    End Sub
+
+    Public Sub BusinessWriteCollectionClassVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteCollectionClass
+        Dim fields As LGFieldCollection = GetFields(TableName)
+        outfile.WriteLine("#Region """ & TableName & "s Class""")
+        If m_dotNetVersion >= DotNetVersions.dotNet20 Then
+            outfile.WriteLine("<Serializable()> Partial Public Class " & SafeVBName(TableName & "s") & " : Inherits CollectionBase")
+            If m_dotNetVersion >= DotNetVersions.dotNet40 Then
+                outfile.WriteLine("    Implements System.Collections.Generic.IEnumerable(Of BusinessLayer." & TableName & ")")
+            End If
+        Else
+            outfile.WriteLine("<Serializable()> Public Class " & SafeVBName(TableName & "s") & " : Inherits CollectionBase")
+        End If
+        outfile.WriteLine("")
+        If m_dotNetVersion >= DotNetVersions.dotNet40 Then
+            outfile.WriteLine("#Region ""LINQ Implementation""")
+            outfile.WriteLine("    Public Shadows Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of BusinessLayer." & TableName & ") Implements System.Collections.Generic.IEnumerable(Of BusinessLayer." & TableName & ").GetEnumerator")
+            outfile.WriteLine("        Return InnerList.Cast(Of BusinessLayer." & TableName & ")().GetEnumerator()")
+            outfile.WriteLine("    End Function")
+            outfile.WriteLine("#End Region")
+        End If
+
+        outfile.WriteLine("#Region ""Enumerated Sort Fields""")
+        outfile.WriteLine(vbTab & "Public Enum SortFields")
+        For Each field As LGField In fields
+            If IsFieldSortable(field) Then outfile.WriteLine(vbTab & vbTab & SafeVBName("Sort_" & field.FieldName))
+        Next
+        outfile.WriteLine(vbTab & "End Enum")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "Public Enum SortType")
+        outfile.WriteLine(vbTab & vbTab & "Ascending = 1")
+        outfile.WriteLine(vbTab & vbTab & "Descending = 2")
+        outfile.WriteLine(vbTab & "End Enum")
+        outfile.WriteLine("")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+        outfile.WriteLine("#Region ""Sort Comparers""")
+        For Each field As LGField In fields
+            If IsFieldSortable(field) Then
+                For Each descending As Boolean In New Boolean() {False, True}
+                    outfile.WriteLine("    Private Class Comp_" & field.FieldName & If(descending, "_D", ""))
+                    outfile.WriteLine("        Implements IComparer")
+                    outfile.WriteLine("")
+                    outfile.WriteLine("        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare")
+                    outfile.WriteLine("            Dim " & TableName & "1 As BusinessLayer." & TableName & " = CType(x, BusinessLayer." & TableName & ")")
+                    outfile.WriteLine("            Dim " & TableName & "2 As BusinessLayer." & TableName & " = CType(y, BusinessLayer." & TableName & ")")
+                    outfile.WriteLine("            Dim j As Integer")
+                    outfile.WriteLine("")
+                    outfile.WriteLine("            Try")
+                    outfile.WriteLine("                j = " & TableName & "1." & SafeVBName(field.FieldName) & ".CompareTo(" & TableName & "2." & SafeVBName(field.FieldName) & ")")
+                    If descending Then
+                        outfile.WriteLine("                If j = 1 Then Return -1")
+                        outfile.WriteLine("                If j = -1 Then Return 1")
+                    End If
+                    outfile.WriteLine("            Catch ex As Exception")
+                    outfile.WriteLine("                j = 0")
+                    outfile.WriteLine("            End Try")
+                    outfile.WriteLine("")
+                    outfile.WriteLine("            Return j")
+                    outfile.WriteLine("        End Function")
+                    outfile.WriteLine("    End Class")
+                    outfile.WriteLine("")
+                Next
+            End If
+        Next
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+        outfile.WriteLine("#Region ""Sort Functions""")
+        outfile.WriteLine("    Public Sub Sort(ByVal SortField As SortFields, ByVal SortMethod As SortType)")
+        For Each field As LGField In fields
+            If IsFieldSortable(field) Then
+                outfile.WriteLine("        If SortField = SortFields." & SafeVBName("Sort_" & field.FieldName) & " Then")
+                outfile.WriteLine("            If SortMethod = SortType.Ascending Then")
+                outfile.WriteLine("                Me.InnerList.Sort(New Comp_" & field.FieldName & ")")
+                outfile.WriteLine("            Else")
+                outfile.WriteLine("                Me.InnerList.Sort(New Comp_" & field.FieldName & "_D)")
+                outfile.WriteLine("            End If")
+                outfile.WriteLine("        End If")
+                outfile.WriteLine("")
+            End If
+        Next
+        outfile.WriteLine("    End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine("    Public Sub Sort(ByVal SortField As SortFields)")
+        outfile.WriteLine("        Sort(SortField, SortType.Ascending)")
+        outfile.WriteLine("    End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "#Region ""Constructors""")
+        outfile.WriteLine(vbTab & vbTab & "Public Sub New()")
+        outfile.WriteLine(vbTab & vbTab & "End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & vbTab & "Public Sub New(ByVal datarows As DataRowCollection)")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "Me.New()")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "Me.Load(datarows)")
+        outfile.WriteLine(vbTab & vbTab & "End Sub")
+        outfile.WriteLine(vbTab & "#End Region")
+        outfile.WriteLine("")
+        outfile.WriteLine("#Region ""Member Functions""")
+        outfile.WriteLine(vbTab & "Protected Sub Load(ByVal dataRows As DataRowCollection)")
+        outfile.WriteLine(vbTab & vbTab & "For Each dr As DataRow In dataRows")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "Me.Add(New " & TableName & "(dr))")
+        outfile.WriteLine(vbTab & vbTab & "Next")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "Default Public Property Item(ByVal index As Integer) As " & TableName)
+        outfile.WriteLine(vbTab & vbTab & "Get")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "Return CType(MyBase.InnerList.Item(index), " & TableName & ")")
+        outfile.WriteLine(vbTab & vbTab & "End Get")
+        outfile.WriteLine(vbTab & vbTab & "Set(ByVal value As " & TableName & ")")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "MyBase.InnerList.Item(index) = value")
+        outfile.WriteLine(vbTab & vbTab & "End Set")
+        outfile.WriteLine(vbTab & "End Property")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "Public Function Add(ByVal val As " & TableName & ") As Integer")
+        outfile.WriteLine(vbTab & vbTab & "Return MyBase.InnerList.Add(val)")
+        outfile.WriteLine(vbTab & "End Function")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+        If Not IsView(TableName) Then
+            outfile.WriteLine("#Region ""Save Function""")
+            outfile.WriteLine(vbTab & "Public Sub Save()")
+            outfile.WriteLine(vbTab & vbTab & "For Each a As " & TableName & " In Me.InnerList")
+            outfile.WriteLine(vbTab & vbTab & vbTab & "a.Save()")
+            outfile.WriteLine(vbTab & vbTab & "Next")
+            outfile.WriteLine(vbTab & "End Sub")
+            outfile.WriteLine("#End Region")
+            outfile.WriteLine("")
+        End If
+        outfile.WriteLine("#Region ""Rollback Sub""")
+        outfile.WriteLine(vbTab & "Public Sub Rollback()")
+        outfile.WriteLine(vbTab & vbTab & "For Each a As " & TableName & " In Me.InnerList")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "a.Rollback()")
+        outfile.WriteLine(vbTab & vbTab & "Next")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "Public Sub GetBySQLStatement(ByVal SQLText As String)")
+        outfile.WriteLine(vbTab & vbTab & "Dim dt As DataTable = DataLayer." & TableName & ".GetBySQLStatement(SQLText)")
+        outfile.WriteLine(vbTab & vbTab & "If Not (dt Is Nothing) Then")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "Me.Load(dt.Rows)")
+        outfile.WriteLine(vbTab & vbTab & "End If")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("")
+        outfile.WriteLine("#Region ""GetAll Subroutine""")
+        If Not m_SuppressComments Then outfile.WriteLine("' Loads all records from the table into the collection")
+        outfile.WriteLine(vbTab & "Public Sub GetAll()")
+        outfile.WriteLine(vbTab & vbTab & "Dim dt As DataTable = DataLayer." & TableName & ".GetAll()")
+        outfile.WriteLine(vbTab & vbTab & "If Not (dt Is Nothing) Then")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "Me.Load(dt.Rows)")
+        outfile.WriteLine(vbTab & vbTab & "End If")
+        outfile.WriteLine(vbTab & "End Sub")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+        For Each row As DataRow In GetForeignKeys(TableName).Rows
+            Dim column As String = CStr(row("FKCOLUMN_NAME"))
+            If Not m_SuppressComments Then outfile.WriteLine("' Get all records which match the passed value of " & column)
+            outfile.WriteLine(vbTab & "Public Sub GetBy" & column & "(ByVal " & column & " As " & GetVBType(GetSQLType(CStr(row("PKTABLE_NAME")), CStr(row("PKCOLUMN_NAME")))) & ")")
+            outfile.WriteLine(vbTab & vbTab & "Dim dt As DataTable = DataLayer." & TableName & ".GetBy" & column & "(" & column & ")")
+            outfile.WriteLine(vbTab & vbTab & "If Not (dt Is Nothing) Then")
+            outfile.WriteLine(vbTab & vbTab & vbTab & "Me.Load(dt.Rows)")
+            outfile.WriteLine(vbTab & vbTab & "End If")
+            outfile.WriteLine(vbTab & "End Sub")
+            outfile.WriteLine("")
+        Next
+    End Sub
+
+    Public Sub BusinessWriteCollectionHeaderVB(ByVal OutFile As System.IO.StreamWriter, ByVal TableName As String, ByVal Serialize As Boolean) Implements ILGVBPlugin.BusinessWriteCollectionHeader
+        If Not m_SuppressComments Then OutFile.WriteLine("' This file was automatically created by LayerGen MMX")
+        OutFile.WriteLine("Option Strict On")
+        OutFile.WriteLine("Option Explicit On")
+        OutFile.WriteLine("")
+        OutFile.WriteLine("Imports Microsoft.VisualBasic")
+        OutFile.WriteLine("Imports System")
+        OutFile.WriteLine("Imports System.Data")
+        OutFile.WriteLine("")
+        OutFile.WriteLine("Namespace BusinessLayer")
+        OutFile.WriteLine("")
+        OutFile.WriteLine("#Region """ & TableName & "s Class""")
+        If Not m_SuppressComments Then OutFile.WriteLine("' Create the table and make it Serializable()")
+        OutFile.WriteLine(If(Serialize, "<Serializable()> ", "") & If(m_dotNetVersion >= DotNetVersions.dotNet20, "Partial ", "") & "Public Class " & SafeVBName(TableName & "s"))
+        OutFile.WriteLine("")
+    End Sub
+
+    Public Sub BusinessWriteCollectionFooterVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteCollectionFooter
+        outfile.WriteLine(vbTab & "End Class")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("End Namespace")
+    End Sub
+
+    Public Sub BusinessWriteCustomQuerySubVB(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.BusinessWriteCustomQuerySub
+        outfile.WriteLine("#Region ""Custom Query Methods""")
+        outfile.WriteLine("        ' TODO: Add your own custom Query Methods")
+        outfile.WriteLine("        ' I have provided an example to show you how easy")
+        outfile.WriteLine("        ' it is to add your own custom query. Don't forget")
+        outfile.WriteLine("        ' to add your query method to the Data layer too")
+        outfile.WriteLine("        '")
+        outfile.WriteLine("        ' Public Sub GetByFirstName(ByVal FirstName As String)")
+        outfile.WriteLine("        '     Dim dt As DataTable = DataLayer." & TableName & ".GetByFirstName(FirstName)")
+        outfile.WriteLine("        '     If Not (dt Is Nothing) Then")
+        outfile.WriteLine("        '         Me.Load(dt.Rows)")
+        outfile.WriteLine("        '     End If")
+        outfile.WriteLine("        ' End Sub")
+        outfile.WriteLine("        '")
+        outfile.WriteLine("#End Region")
+        outfile.WriteLine("")
+    End Sub
+
+    Public Sub BusinessWriteInterfaceFileVB(ByVal outfile As System.IO.StreamWriter) Implements ILGVBPlugin.BusinessWriteInterfaceFile
+        outfile.WriteLine("Namespace BusinessLayer")
+        outfile.WriteLine("")
+        outfile.WriteLine(vbTab & "Public Interface IBusiness")
+        outfile.WriteLine(vbTab & vbTab & "Sub Validate()")
+        outfile.WriteLine(vbTab & vbTab & "Sub Rollback()")
+        outfile.WriteLine(vbTab & "End Interface")
+        outfile.WriteLine("End Namespace")
+    End Sub
+
+    Public Sub CreateEncryptFileVB(ByVal OutputFile As System.IO.StreamWriter) Implements ILGVBPlugin.CreateEncryptFile
+        OutputFile.WriteLine("Imports System")
+        OutputFile.WriteLine("Imports System.IO")
+        OutputFile.WriteLine("Imports System.Xml")
+        OutputFile.WriteLine("Imports System.Text")
+        OutputFile.WriteLine("Imports System.Security.Cryptography")
+        OutputFile.WriteLine("")
+        OutputFile.WriteLine("Public Class Encryption64")
+        OutputFile.WriteLine(vbTab & "Private key() As Byte = {}")
+        OutputFile.WriteLine(vbTab & "Private IV() As Byte = {&H12, &H34, &H56, &H78, &H90, &HAB, &HCD, &HEF}")
+        OutputFile.WriteLine("")
+        OutputFile.WriteLine(vbTab & "Public Function Decrypt(ByVal stringToDecrypt As String, ByVal sEncryptionKey As String) As String")
+        OutputFile.WriteLine(vbTab & vbTab & "Dim inputByteArray(stringToDecrypt.Length) As Byte")
+        OutputFile.WriteLine(vbTab & vbTab & "Try")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "key = System.Text.Encoding.UTF8.GetBytes(Left(sEncryptionKey, 8))")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim des As New DESCryptoServiceProvider")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "inputByteArray = Convert.FromBase64String(stringToDecrypt)")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim ms As New MemoryStream")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim cs As New CryptoStream(ms, des.CreateDecryptor(key, IV), CryptoStreamMode.Write)")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "cs.Write(inputByteArray, 0, inputByteArray.Length)")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "cs.FlushFinalBlock()")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Return System.Text.Encoding.UTF8.GetString(ms.ToArray())")
+        OutputFile.WriteLine(vbTab & vbTab & "Catch e As Exception")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Return e.Message")
+        OutputFile.WriteLine(vbTab & vbTab & "End Try")
+        OutputFile.WriteLine(vbTab & "End Function")
+        OutputFile.WriteLine("")
+        OutputFile.WriteLine(vbTab & "Public Function Encrypt(ByVal stringToEncrypt As String, ByVal SEncryptionKey As String) As String")
+        OutputFile.WriteLine(vbTab & vbTab & "Try")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "key = System.Text.Encoding.UTF8.GetBytes(Left(SEncryptionKey, 8))")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim des As New DESCryptoServiceProvider")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim inputByteArray() As Byte = Encoding.UTF8.GetBytes(stringToEncrypt)")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim ms As New MemoryStream")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Dim cs As New CryptoStream(ms, des.CreateEncryptor(key, IV), CryptoStreamMode.Write)")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "cs.Write(inputByteArray, 0, inputByteArray.Length)")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "cs.FlushFinalBlock()")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Return Convert.ToBase64String(ms.ToArray())")
+        OutputFile.WriteLine(vbTab & vbTab & "Catch e As Exception")
+        OutputFile.WriteLine(vbTab & vbTab & vbTab & "Return e.Message")
+        OutputFile.WriteLine(vbTab & vbTab & "End Try")
+        OutputFile.WriteLine(vbTab & "End Function")
+        OutputFile.WriteLine("End Class")
+    End Sub
+#End Region
 End Class

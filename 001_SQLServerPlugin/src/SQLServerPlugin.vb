@@ -23,7 +23,7 @@ Partial Public Class SQLServerPlugin
     ''' </summary>
     Private m_SuppressComments As Boolean
     ''' <summary>
-    ''' In this file this is only compared against DotNet_20, to decide whether the class is
+    ''' In this file this is only compared against dotNet20, to decide whether the class is
     ''' partial.
     ''' </summary>
     Private m_dotNetVersion As LGInterfaces.DotNetVersions
@@ -32,6 +32,18 @@ Partial Public Class SQLServerPlugin
     Private m_FalseErase As Boolean
     Private m_FalseEraseField As String
     Private m_EncryptedConnectionString As Boolean
+
+    ''' <summary>
+    ''' The host's panel for this plugin's options; AddGUIElements fills it.
+    ''' </summary>
+    Public Property OptionsControl() As Control Implements LGInterfaces.ILGSQLPlugin.OptionsControl
+        Get
+            Return m_OptionsControl
+        End Get
+        Set(ByVal value As Control)
+            m_OptionsControl = value
+        End Set
+    End Property
 
     ReadOnly Property NewFileOnPartial() As Boolean Implements LGInterfaces.ILGCSPlugin.NewFileOnPartial
         Get
@@ -48,31 +60,31 @@ Partial Public Class SQLServerPlugin
     ''' run for one table. The accessors written under this flag use m_EncryptKey, which is only
     ''' declared when the flag was set for the instance variables.
     ''' </summary>
-    Public WriteOnly Property Encryption() As Boolean
+    Public WriteOnly Property Encryption() As Boolean Implements LGInterfaces.ILGCSPlugin.Encryption
         Set(ByVal Value As Boolean)
             m_Encryption = Value
         End Set
     End Property
 
-    Public WriteOnly Property FalseErase() As Boolean
+    Public WriteOnly Property FalseErase() As Boolean Implements LGInterfaces.ILGCSPlugin.FalseErase
         Set(ByVal Value As Boolean)
             m_FalseErase = Value
         End Set
     End Property
 
-    Public WriteOnly Property SuppressComments() As Boolean
+    Public WriteOnly Property SuppressComments() As Boolean Implements LGInterfaces.ILGCSPlugin.SuppressComments
         Set(ByVal Value As Boolean)
             m_SuppressComments = Value
         End Set
     End Property
 
-    Public WriteOnly Property FalseEraseField() As String
+    Public WriteOnly Property FalseEraseField() As String Implements LGInterfaces.ILGCSPlugin.FalseEraseField
         Set(ByVal Value As String)
             m_FalseEraseField = Value
         End Set
     End Property
 
-    Public WriteOnly Property EncryptedConnectionString() As Boolean
+    Public WriteOnly Property EncryptedConnectionString() As Boolean Implements LGInterfaces.ILGCSPlugin.EncryptedConnectionString
         Set(ByVal Value As Boolean)
             m_EncryptedConnectionString = Value
         End Set
@@ -85,7 +97,7 @@ Partial Public Class SQLServerPlugin
     ''' instance GetConnectString. DataWriteConnectStringRoutines must write that method into the
     ''' same class.
     ''' </summary>
-    Public Sub DataWriteGetBySQLStatement(ByVal OutFile As StreamWriter, ByVal TableNamea As String) Implements LGInterfaces.ILGSQLPlugin.DataWriteGetBySQLStatement
+    Public Sub DataWriteGetBySQLStatement(ByVal OutFile As StreamWriter, ByVal TableNamea As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetBySQLStatement
         OutFile.WriteLine("#region ""GetBySQLStatement SubRoutine""")
         OutFile.WriteLine(vbTab & "public static DataTable GetBySQLStatement(string SQLText)")
         OutFile.WriteLine(vbTab & "{")
@@ -165,7 +177,7 @@ Partial Public Class SQLServerPlugin
             OutFile.WriteLine("// of our class in a session variable or save and load it from disk")
         End If
         ' Partial classes need C# 2.0, so targets before .NET 2.0 get a plain class.
-        If m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet_20 Then
+        If m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20 Then
             OutFile.WriteLine("[Serializable()] public partial class " & SafeCSName(TableName))
         Else
             OutFile.WriteLine("[Serializable()] public class " & SafeCSName(TableName))
