@@ -257,13 +257,13 @@ Partial Public Class SQLServerPlugin
             m_OptionsControl.Controls.Add(txt)
         Next
         SQLAuthRB.Name = "SQLServerPluginRadioButton1"
-        SQLAuthRB.Text = "SQL Server Authentication"
+        SQLAuthRB.Text = "SQL Authentication"
         SQLAuthRB.Location = New System.Drawing.Point(4, 100)
-        SQLAuthRB.Size = New System.Drawing.Size(150, 24)
+        SQLAuthRB.AutoSize = True
         WindowsAuthRB.Name = "SQLServerPluginRadioButton2"
         WindowsAuthRB.Text = "Windows Authentication"
-        WindowsAuthRB.Location = New System.Drawing.Point(156, 100)
-        WindowsAuthRB.Size = New System.Drawing.Size(128, 24)
+        WindowsAuthRB.Location = New System.Drawing.Point(136, 100)
+        WindowsAuthRB.AutoSize = True
         m_OptionsControl.Controls.Add(SQLAuthRB)
         m_OptionsControl.Controls.Add(WindowsAuthRB)
     End Sub

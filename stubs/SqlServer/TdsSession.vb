@@ -13,6 +13,7 @@ Public Class TdsSession
 
     Public Sub New(ByVal client As TcpClient, ByVal catalog As Catalog)
         m_Client = client
+        m_Client.NoDelay = True
         m_Stream = client.GetStream()
         m_Catalog = catalog
     End Sub
@@ -78,9 +79,15 @@ Public Class TdsSession
             Dim size As Integer = Math.Min(PacketSize - 8, data.Length - offset)
             Dim last As Boolean = offset + size >= data.Length
             Dim total As Integer = size + 8
-            Dim header() As Byte = {4, CByte(If(last, 1, 0)), CByte(total >> 8), CByte(total And &HFF), 0, 51, id, 0}
-            m_Stream.Write(header, 0, 8)
-            m_Stream.Write(data, offset, size)
+            Dim packet(total - 1) As Byte
+            packet(0) = 4
+            packet(1) = CByte(If(last, 1, 0))
+            packet(2) = CByte(total >> 8)
+            packet(3) = CByte(total And &HFF)
+            packet(5) = 51
+            packet(6) = id
+            Array.Copy(data, offset, packet, 8, size)
+            m_Stream.Write(packet, 0, total)
             offset += size
             id = CByte((id + 1) And &HFF)
             If last Then Exit Do
