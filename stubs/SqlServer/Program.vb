@@ -25,6 +25,7 @@ Public Module Program
             Console.Error.WriteLine("Usage: SqlServerStandIn <schema.sql> [port]")
             Return 2
         End If
+        Console.SetOut(New StreamWriter(Console.OpenStandardOutput()) With {.AutoFlush = True})
         Dim catalog As New Catalog(Schema.Load(File.ReadAllText(scriptPath)))
         Dim listener As New TcpListener(IPAddress.Loopback, port)
         listener.Start()
