@@ -21,7 +21,7 @@ Partial Public Class MSAccessPlugin
     ''' This returns True only when the soft-delete form was written. It returns False both for a
     ''' hard delete and when nothing was written at all because the table has no primary key.
     ''' </summary>
-    Public Function DataWriteDeleteSub(ByVal outfile As IO.StreamWriter, ByVal TableName As String) As Boolean Implements ILGVBPlugin.DataWriteDeleteSub, ILGCSPlugin.DataWriteDeleteSub, ILGSQLPlugin.DataWriteDeleteSub
+    Public Function DataWriteDeleteSub(ByVal outfile As IO.StreamWriter, ByVal TableName As String) As Boolean Implements ILGCSPlugin.DataWriteDeleteSub
         ' Every generated delete passes the primary key as its only parameter, so a table without
         ' one gets no delete code.
         If Not HasPrimaryKey(TableName) Then
@@ -177,7 +177,7 @@ Partial Public Class MSAccessPlugin
 
     End Function
 
-    Public Sub DataWriteSaveSub(ByVal outfile As IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.DataWriteSaveSub, ILGCSPlugin.DataWriteSaveSub, ILGSQLPlugin.DataWriteSaveSub
+    Public Sub DataWriteSaveSub(ByVal outfile As IO.StreamWriter, ByVal TableName As String) Implements ILGCSPlugin.DataWriteSaveSub
         Dim fields As LGInterfaces.LGFieldCollection
         Dim field As LGInterfaces.LGField
         Dim HasPrimary As Boolean
@@ -259,7 +259,7 @@ Partial Public Class MSAccessPlugin
                 ' compared with their default value instead. default(T) is only valid C# from .NET
                 ' 2 on. Older targets get a literal 0 or false.
                 If ((field.FieldType = OleDbType.Integer) Or (field.FieldType = OleDbType.Boolean)) Then
-                    If (m_dotNetVersion >= DotNetVersions.DotNet2) Then
+                    If (m_dotNetVersion >= DotNetVersions.dotNet20) Then
                         outfile.WriteLine("			if (this.m_" & field.FieldName & " != default(" & GetCSType(field.FieldType) & ")) {")
                     Else
                         If (field.FieldType = OleDbType.Integer) Then
@@ -375,7 +375,7 @@ Partial Public Class MSAccessPlugin
     ''' One GetBy method is written for each foreign key column. For table Orders with foreign key
     ''' CustomerID, it calls the procedure "spOrdersGetByCustomerID".
     ''' </summary>
-    Public Sub DataWriteGetBySubs(ByVal outfile As IO.StreamWriter, ByVal TableName As String) Implements ILGVBPlugin.DataWriteGetBySubs, ILGCSPlugin.DataWriteGetBySubs, ILGSQLPlugin.DataWriteGetBySubs
+    Public Sub DataWriteGetBySubs(ByVal outfile As IO.StreamWriter, ByVal TableName As String) Implements ILGCSPlugin.DataWriteGetBySubs
         Dim ForeignKeys As DataTable
         Dim ForeignKey As DataRow
 
@@ -435,7 +435,7 @@ Partial Public Class MSAccessPlugin
 
     End Sub
 
-    Public Sub DataWriteGetAllSub(ByVal outfile As IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGVBPlugin.DataWriteGetAllSub, LGInterfaces.ILGCSPlugin.DataWriteGetAllSub, ILGSQLPlugin.DataWriteGetAllSub
+    Public Sub DataWriteGetAllSub(ByVal outfile As IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetAllSub
         outfile.WriteLine("#region ""GetAll SubRoutine""")
         If (m_SuppressComments = False) Then
             outfile.WriteLine("	// This function will retrieve ALL the rows in the table")

@@ -17,7 +17,7 @@ Partial Public Class MSAccessPlugin
 
     Public Sub DataWriteCustomQuerySub(ByVal outfile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteCustomQuerySub
 
-        If m_dotNetVersion >= DotNetVersions.dotNet2 And NewFileOnPartial Then
+        If m_dotNetVersion >= DotNetVersions.dotNet20 And NewFileOnPartial Then
             WritePartialClassHeaderCS(outfile, TableName)
         End If
 
@@ -103,7 +103,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("			// If this is an ASP.NET application, comment the line above and uncomment")
         outfile.WriteLine("			// the line below. The line below will pull the connection string from the web.config file")
 
-        If m_dotNetVersion >= DotNetVersions.dotNet2 Then
+        If m_dotNetVersion >= DotNetVersions.dotNet20 Then
             If m_EncryptedConnectionString Then
                 outfile.WriteLine("			// return enc.Decrypt(System.Configuration.ConfigurationManager.ConnectionStrings[""MSAccessServer""].ConnectionString,""YOUR_ENCRYPTION_KEY"");")
             Else
@@ -200,8 +200,8 @@ Partial Public Class MSAccessPlugin
 
         outfile.WriteLine("#region ""{0}s Class""", TableName)
         outfile.WriteLine("[Serializable()]")
-        If m_dotNetVersion >= DotNetVersions.dotNet2 Then
-            If m_dotNetVersion >= DotNetVersions.dotNet4 Then
+        If m_dotNetVersion >= DotNetVersions.dotNet20 Then
+            If m_dotNetVersion >= DotNetVersions.dotNet40 Then
                 outfile.WriteLine("public partial class " & SafeCSName(TableName & "s") & " : CollectionBase, System.Collections.Generic.IEnumerable<BusinessLayer." & TableName & ">")
             Else
                 outfile.WriteLine("public partial class " & SafeCSName(TableName & "s") & " : CollectionBase")
@@ -212,7 +212,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("{")
         outfile.WriteLine("")
 
-        If m_dotNetVersion >= DotNetVersions.dotNet4 Then
+        If m_dotNetVersion >= DotNetVersions.dotNet40 Then
             outfile.WriteLine("#region ""LINQ implementation""")
             outfile.WriteLine("    public new System.Collections.Generic.IEnumerator<" & "BusinessLayer." & TableName & "> GetEnumerator()")
             outfile.WriteLine("    {")
@@ -446,7 +446,7 @@ Partial Public Class MSAccessPlugin
             OutFile.WriteLine("// Create the table and make it Serializable()")
         End If
 
-        If m_dotNetVersion >= DotNetVersions.dotNet2 Then
+        If m_dotNetVersion >= DotNetVersions.dotNet20 Then
             If Serialize Then
                 OutFile.WriteLine("[Serializable()]")
                 OutFile.WriteLine("public partial class " + SafeCSName(TableName + "s"))
@@ -509,7 +509,7 @@ Partial Public Class MSAccessPlugin
 
     End Sub
 
-    Public Sub CreateEncryptFile(ByVal OutputFile As StreamWriter)
+    Public Sub CreateEncryptFile(ByVal OutputFile As StreamWriter) Implements LGInterfaces.ILGCSPlugin.CreateEncryptFile
 
         OutputFile.WriteLine("using System;")
         OutputFile.WriteLine("using System.IO;")

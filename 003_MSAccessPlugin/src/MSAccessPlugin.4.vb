@@ -142,13 +142,13 @@ Partial Public Class MSAccessPlugin
 
 #Region " Implement ILGPlugin "
 
-    Public ReadOnly Property LGTargetVersion() As String Implements ILGPlugin.LGTargetVersion
+    Public ReadOnly Property LGTargetVersion() As String Implements ILGSQLPlugin.LGTargetVersion
         Get
             LGTargetVersion = "1.00"
         End Get
     End Property
 
-    Public Property DotNetTargetVersion() As LGInterfaces.DotNetVersions Implements LGInterfaces.ILGPlugin.DotNetTargetVersion
+    Public Property DotNetTargetVersion() As LGInterfaces.DotNetVersions Implements LGInterfaces.ILGSQLPlugin.DotNetTargetVersion
         Get
             Return m_dotNetVersion
         End Get
@@ -157,20 +157,20 @@ Partial Public Class MSAccessPlugin
         End Set
     End Property
 
-    Public ReadOnly Property PluginName() As String Implements ILGPlugin.PluginName
+    Public ReadOnly Property PluginName() As String Implements ILGSQLPlugin.PluginName
         Get
             PluginName = "Microsoft Access Plugin"
         End Get
     End Property
 
 
-    Public ReadOnly Property PluginVersion() As String Implements ILGPlugin.PluginVersion
+    Public ReadOnly Property PluginVersion() As String Implements ILGSQLPlugin.PluginVersion
         Get
             PluginVersion = "1.00"
         End Get
     End Property
 
-    Public ReadOnly Property FriendlyName() As String Implements ILGSQLPlugin.FriendlyName, ILGCSPlugin.FriendlyName, ILGVBPlugin.FriendlyName
+    Public ReadOnly Property FriendlyName() As String Implements ILGSQLPlugin.FriendlyName
         Get
             Return "Microsoft Access Plugin"
         End Get
@@ -211,7 +211,53 @@ Partial Public Class MSAccessPlugin
 #Region " GUI Implement ILGPlugin "
 
 
-    Public Sub LGInitialize() Implements ILGPlugin.LGInitialize
+    Public Property OptionsControl() As Control Implements ILGSQLPlugin.OptionsControl
+        Get
+            Return m_OptionsControl
+        End Get
+        Set(ByVal value As Control)
+            m_OptionsControl = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Puts the database file box and its Browse button on the host's panel, under the names the
+    ''' other members look them up by.
+    ''' </summary>
+    Private Sub AddGUIElements()
+        Dim lbl As New Label
+        lbl.Text = "Database File:"
+        lbl.Location = New System.Drawing.Point(4, 7)
+        lbl.Size = New System.Drawing.Size(80, 16)
+        lbl.BackColor = System.Drawing.Color.Transparent
+        Dim txt As New TextBox
+        txt.Name = "MSAccessPluginTextBox1"
+        txt.Location = New System.Drawing.Point(84, 4)
+        txt.Size = New System.Drawing.Size(168, 20)
+        BrowseButton.Name = "BrowseButton"
+        BrowseButton.Text = "..."
+        BrowseButton.ToolTipText = "Browse"
+        BrowseButton.Location = New System.Drawing.Point(256, 3)
+        BrowseButton.Size = New System.Drawing.Size(24, 23)
+        m_OptionsControl.Controls.Add(lbl)
+        m_OptionsControl.Controls.Add(txt)
+        m_OptionsControl.Controls.Add(BrowseButton)
+    End Sub
+
+    ''' <summary>
+    ''' The control on the options panel with the given name, or Nothing.
+    ''' </summary>
+    Private Function FetchControl(ByVal name As String) As Control
+        Return m_OptionsControl.Controls(name)
+    End Function
+
+    Private Sub BrowseButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowseButton.Click
+        Dim ofd As New OpenFileDialog
+        ofd.Filter = "Access Databases (*.mdb)|*.mdb|All Files (*.*)|*.*"
+        If ofd.ShowDialog() = DialogResult.OK Then CType(FetchControl("MSAccessPluginTextBox1"), TextBox).Text = ofd.FileName
+    End Sub
+
+    Public Sub LGInitialize() Implements ILGSQLPlugin.LGInitialize
         AddGUIElements()
     End Sub
 
@@ -219,7 +265,7 @@ Partial Public Class MSAccessPlugin
     ''' The path in the text box is saved before the connection is closed. It is saved even if
     ''' no connection was ever opened.
     ''' </summary>
-    Public Sub LGDestroy() Implements ILGPlugin.LGDestroy
+    Public Sub LGDestroy() Implements ILGSQLPlugin.LGDestroy
         WriteToRegistry(RegistryHive.CurrentUser, "Software\Sample Vendor\LayerGen MMX\MSAccess Plugin\", "FileName", CType(FetchControl("MSAccessPluginTextBox1"), TextBox).Text)
 
         ' SqlConnection is only set once Create Layers has been pressed.
@@ -231,7 +277,7 @@ Partial Public Class MSAccessPlugin
     ''' Restores the last saved database path into the text box. ret is passed as the default
     ''' value for RegValue.
     ''' </summary>
-    Public Sub PluginSelected() Implements ILGPlugin.PluginSelected
+    Public Sub PluginSelected() Implements ILGSQLPlugin.PluginSelected
         AddGUIElements()
 
         Dim ret As String = ""
@@ -381,7 +427,7 @@ Partial Public Class MSAccessPlugin
     ''' Must run before any schema or query method, because they all use the connection opened
     ''' here.
     ''' </summary>
-    Public Sub CreateLayersButtonPressed() Implements ILGSQLPlugin.CreateLayersButtonPressed, ILGCSPlugin.CreateLayersButtonPressed, ILGVBPlugin.CreateLayersButtonPressed
+    Public Sub CreateLayersButtonPressed() Implements ILGSQLPlugin.CreateLayersButtonPressed
 
         For Each ctrl As Control In m_OptionsControl.Controls
             If ctrl.Name = "MSAccessPluginTextBox1" Then
@@ -604,12 +650,12 @@ Partial Public Class MSAccessPlugin
 
         Outputfile.WriteLine("")
 
-        ' Builds one saved query per foreign key row, named after the referenced key column,
+        ' Builds one saved query per foreign key row, named after the foreign key column,
         ' and writes a matching copy to the output file.
         While fkeycount < Tables.Rows.Count
 
             Outputfile.Write("SELECT ")
-            v = v & "SELECT "
+            v = "SELECT "
 
             Dim fn As String
 
@@ -629,7 +675,7 @@ Partial Public Class MSAccessPlugin
             v = v & "FROM " & tn & " WHERE (((" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & "']));"
             v = v & vbCrLf
 
-            CreateProcedure("sp" & tn & "GetBy" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME"), v)
+            CreateProcedure("sp" & tn & "GetBy" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME"), v)
 
             Outputfile.WriteLine("WHERE (((" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & "']));")
             Outputfile.WriteLine("")

@@ -14,7 +14,7 @@ Partial Public Class MSAccessPlugin
 
 #Region "ILG Code SQL"
 	' This plugin only works with a complete database and can not split the database
-	Public ReadOnly Property NewFileOnPartial() As Boolean Implements LGInterfaces.ILGSQLPlugin.NewFileOnPartial
+	Public ReadOnly Property ILGVBPlugin_NewFileOnPartial() As Boolean Implements LGInterfaces.ILGVBPlugin.NewFileOnPartial
 		Get
 			' True tells the host that output is always written to a new file, because this plugin
 			' cannot split a database.
@@ -23,31 +23,31 @@ Partial Public Class MSAccessPlugin
 	End Property
 
 	'Set any plugin options, you should abserve all of the options below
-	Private WriteOnly Property SuppressComments() As Boolean Implements LGInterfaces.ILGVBPlugin.SuppressComments
+	Private WriteOnly Property ILGVBPlugin_SuppressComments() As Boolean Implements LGInterfaces.ILGVBPlugin.SuppressComments
 		Set(value As Boolean)
 			m_SuppressComments = value
 		End Set
 	End Property
 
-	Private WriteOnly Property Encryption() As Boolean Implements LGInterfaces.ILGVBPlugin.Encryption
+	Private WriteOnly Property ILGVBPlugin_Encryption() As Boolean Implements LGInterfaces.ILGVBPlugin.Encryption
 		Set(value As Boolean)
 			m_Encryption = value
 		End Set
 	End Property
 
-	Private WriteOnly Property FalseErase() As Boolean Implements LGInterfaces.ILGVBPlugin.FalseErase
+	Private WriteOnly Property ILGVBPlugin_FalseErase() As Boolean Implements LGInterfaces.ILGVBPlugin.FalseErase
 		Set(value As Boolean)
 			m_FalseErase = value
 		End Set
 	End Property
 
-	Private WriteOnly Property FalseEraseField() As String Implements LGInterfaces.ILGVBPlugin.FalseEraseField
+	Private WriteOnly Property ILGVBPlugin_FalseEraseField() As String Implements LGInterfaces.ILGVBPlugin.FalseEraseField
 		Set(value As String)
 			m_FalseEraseField = value
 		End Set
 	End Property
 
-	Private WriteOnly Property EncryptedConnectionString() As Boolean Implements LGInterfaces.ILGVBPlugin.EncryptedConnectionString
+	Private WriteOnly Property ILGVBPlugin_EncryptedConnectionString() As Boolean Implements LGInterfaces.ILGVBPlugin.EncryptedConnectionString
 		Set(value As Boolean)
 			m_EncryptedConnectionString = value
 		End Set
@@ -97,7 +97,7 @@ Partial Public Class MSAccessPlugin
 			OutFile.WriteLine("' of our class in a session variable or save and load it from disk")
 		End If
 		' The Partial keyword first appeared with .NET 2.0, so older targets get a plain class.
-		If m_dotNetVersion >= LGInterfaces.DotNetVersions.DotNet2_0 Then
+		If m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20 Then
 			OutFile.WriteLine("<Serializable()> Partial Public Class " & SafeVBName(TableName))
 		Else
 			OutFile.WriteLine("<Serializable()> Public Class " & SafeVBName(TableName))
@@ -152,7 +152,7 @@ Partial Public Class MSAccessPlugin
 	End Sub
 
 #Region " GetFields & GetReader & Helper Methods "
-	Public Function IsIdentityField(ByVal tablename As String, ByVal fieldname As String) As Boolean Implements LGInterfaces.ILGSQLPlugin.IsIdentityField
+	Public Function IsIdentityField(ByVal tablename As String, ByVal fieldname As String) As Boolean
 		Dim dr As DataRow
 		Dim dt As DataTable
 		Dim cmd As New OleDbCommand
@@ -322,11 +322,11 @@ Partial Public Class MSAccessPlugin
 
 	End Function
 
-	Public Function GetFields(ByVal Table As LGInterfaces.LGTable) As LGInterfaces.LGFieldCollection Implements LGInterfaces.ILGSQLPlugin.GetFields
+	Public Function GetFields(ByVal Table As LGInterfaces.LGTable) As LGInterfaces.LGFieldCollection
 		Return GetFields(Table.TableName)
 	End Function
 
-	Public Function GetFields(ByVal TableName As String) As LGInterfaces.LGFieldCollection Implements LGInterfaces.ILGSQLPlugin.GetFields
+	Public Function GetFields(ByVal TableName As String) As LGInterfaces.LGFieldCollection
 		Dim dt As DataTable
 		Dim lgf As LGField
 		Dim lgfc As New LGFieldCollection

@@ -359,10 +359,10 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("")
         outfile.WriteLine("Namespace DataLayer")
         outfile.WriteLine("")
-        outfile.WriteLine("#Region """ & Me.SafeVBName(TableName) & " Custom Query Class""")
+        outfile.WriteLine("#Region """ & SafeVBName(TableName) & " Custom Query Class""")
         ' SafeVBName must yield the same name as the main data class, or this partial will not
         ' merge with it.
-        outfile.WriteLine("Partial Public Class " & Me.SafeVBName(TableName))
+        outfile.WriteLine("Partial Public Class " & SafeVBName(TableName))
 
     End Sub
 
@@ -370,7 +370,7 @@ Partial Public Class MSAccessPlugin
         ' Partial classes need .NET 2.0 or later. When this header is written, the custom
         ' query section becomes a separate partial file of the same data class.
         ' DataWriteFooterVB closes it.
-        If (m_dotNetVersion >= DotNetVersions.DotNet2) And Me.NewFileOnPartial Then
+        If (m_dotNetVersion >= DotNetVersions.dotNet20) And Me.NewFileOnPartial Then
             Me.WritePartialClassHeaderVB(outfile, TableName)
         End If
 
@@ -463,7 +463,7 @@ Partial Public Class MSAccessPlugin
         ' ConfigurationManager.ConnectionStrings exists from .NET 2.0 on; earlier targets get
         ' the ConfigurationSettings.AppSettings form. In the encrypted variants, the
         ' MSAccessServer entry is expected to hold ciphertext made with the same key.
-        If Me.DotNetTargetVersion >= DotNetVersions.DotNet2 Then
+        If Me.DotNetTargetVersion >= DotNetVersions.dotNet20 Then
             If m_EncryptedConnectionString Then
                 outfile.WriteLine(Chr(9) & Chr(9) & Chr(9) & "' Return enc.Decrypt(ConfigurationManager.ConnectionStrings(""MSAccessServer"").ConnectionString,""ENCRYPTION_KEY_PLACEHOLDER"")")
             Else
@@ -493,11 +493,11 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("")
         outfile.WriteLine("Namespace BusinessLayer")
         outfile.WriteLine("")
-        outfile.WriteLine("#Region """ & Me.SafeVBName(TableName) & " Class""")
+        outfile.WriteLine("#Region """ & SafeVBName(TableName) & " Class""")
         ' The business class inherits the data class with the same SafeVBName, so both layers
         ' must name a table identically.
-        outfile.WriteLine("<Serializable()> Public Class " & Me.SafeVBName(TableName))
-        outfile.WriteLine("    Inherits DataLayer." & Me.SafeVBName(TableName))
+        outfile.WriteLine("<Serializable()> Public Class " & SafeVBName(TableName))
+        outfile.WriteLine("    Inherits DataLayer." & SafeVBName(TableName))
 
         ' IBusiness is satisfied by the Rollback and Validate members that
         ' BusinessWriteImplementationVB writes, so both writers must run for the class to

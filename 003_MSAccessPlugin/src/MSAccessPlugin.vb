@@ -35,31 +35,31 @@ Partial Public Class MSAccessPlugin
     ''' These write-only settings are read while the DataWrite methods run. Set them before
     ''' generating any table.
     ''' </summary>
-    Public WriteOnly Property Encryption() As Boolean
+    Public WriteOnly Property Encryption() As Boolean Implements LGInterfaces.ILGCSPlugin.Encryption
         Set(ByVal Value As Boolean)
             m_Encryption = Value
         End Set
     End Property
 
-    Public WriteOnly Property FalseErase() As Boolean
+    Public WriteOnly Property FalseErase() As Boolean Implements LGInterfaces.ILGCSPlugin.FalseErase
         Set(ByVal Value As Boolean)
             m_FalseErase = Value
         End Set
     End Property
 
-    Public WriteOnly Property SuppressComments() As Boolean
+    Public WriteOnly Property SuppressComments() As Boolean Implements LGInterfaces.ILGCSPlugin.SuppressComments
         Set(ByVal Value As Boolean)
             m_SuppressComments = Value
         End Set
     End Property
 
-    Public WriteOnly Property FalseEraseField() As String
+    Public WriteOnly Property FalseEraseField() As String Implements LGInterfaces.ILGCSPlugin.FalseEraseField
         Set(ByVal Value As String)
             m_FalseEraseField = Value
         End Set
     End Property
 
-    Public WriteOnly Property EncryptedConnectionString() As Boolean
+    Public WriteOnly Property EncryptedConnectionString() As Boolean Implements LGInterfaces.ILGCSPlugin.EncryptedConnectionString
         Set(ByVal Value As Boolean)
             m_EncryptedConnectionString = Value
         End Set
@@ -73,7 +73,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes a static method that runs arbitrary SQL text against the shared connection string and
     ''' returns the first result table.
     ''' </summary>
-    Public Sub DataWriteGetBySQLStatement(ByVal OutFile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteGetBySQLStatement(ByVal OutFile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetBySQLStatement
         OutFile.WriteLine("#region ""GetBySQLStatement SubRoutine""")
         OutFile.WriteLine(vbTab & "public static DataTable GetBySQLStatement(string SQLText)")
         OutFile.WriteLine(vbTab & "{")
@@ -122,7 +122,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes the usings, the DataLayer namespace and the class declaration. It leaves the
     ''' namespace and class braces open for the later writers.
     ''' </summary>
-    Public Sub DataWriteHeader(ByVal OutFile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteHeader(ByVal OutFile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteHeader
         If Me.m_SuppressComments = False Then
             OutFile.WriteLine("// This file was automatically created by LayerGen MMX")
             OutFile.WriteLine("")
@@ -143,7 +143,7 @@ Partial Public Class MSAccessPlugin
         If Not m_SuppressComments Then OutFile.WriteLine("// of our class in a session variable or save and load it from disk")
         ' The partial keyword is available only from .NET 2 onward, so earlier targets get a plain
         ' class.
-        If m_dotNetVersion >= LGInterfaces.DotNetVersions.NET2 Then
+        If m_dotNetVersion >= LGInterfaces.DotNetVersions.dotNet20 Then
             OutFile.WriteLine("[Serializable()] public partial class " & SafeCSName(TableName))
         Else
 
@@ -157,7 +157,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes one protected member per field, the bookkeeping flags, the optional key, and one
     ''' cached object per foreign key.
     ''' </summary>
-    Public Sub DataWriteInstanceVariables(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteInstanceVariables(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteInstanceVariables
         Dim lgfCollection As LGInterfaces.LGFieldCollection
         Dim lgf As LGInterfaces.LGField
         Dim dtTable As DataTable
@@ -216,7 +216,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes the empty constructor (insert), the primary-key constructor (loads a record) and the
     ''' DataRow constructor (fills from a row).
     ''' </summary>
-    Public Sub DataWriteConstructors(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteConstructors(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteConstructors
         outfile.WriteLine("#region ""Constructors""")
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & "// This is the default empty constructor. Basically")
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & "// all it does is setup the connectionstring")
@@ -281,7 +281,7 @@ Partial Public Class MSAccessPlugin
     ''' <summary>
     ''' Writes one get/set property per field, plus one lazily created property per foreign key.
     ''' </summary>
-    Public Sub DataWriteProperties(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteProperties(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteProperties
         Dim lgfCollection As LGInterfaces.LGFieldCollection
         Dim lgf As LGInterfaces.LGField
         Dim dtTable As DataTable
@@ -357,7 +357,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes the instance and static routines that read the connection string from
     ''' DataLayer.Universal.
     ''' </summary>
-    Public Sub DataWriteConnectStringRoutines(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteConnectStringRoutines(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteConnectStringRoutines
         outfile.WriteLine("#region ""Connection Routines""")
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & "// This sub sets our member m_connectString to the value of the connection string,")
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & "// As pulled from our Universal file")
@@ -387,7 +387,7 @@ Partial Public Class MSAccessPlugin
     ''' <summary>
     ''' Writes Copy, which assigns every column of a DataRow to its member by column name.
     ''' </summary>
-    Public Sub DataWriteCopySub(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteCopySub(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteCopySub
         Dim lgfCollection As LGInterfaces.LGFieldCollection
         Dim lgf As LGInterfaces.LGField
 
@@ -426,7 +426,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes Fill, which loads non-null columns and uses the primary-key column to decide whether
     ''' the object is an update.
     ''' </summary>
-    Public Sub DataWriteFillSub(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteFillSub(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteFillSub
         Dim lgfCollection As LGInterfaces.LGFieldCollection
         Dim lgf As LGInterfaces.LGField
         Dim sPrimaryKey As String
@@ -477,7 +477,7 @@ Partial Public Class MSAccessPlugin
     ''' Writes Get, which loads one record through the Select query and passes its first row to
     ''' Fill. It writes nothing for a table without a primary key.
     ''' </summary>
-    Public Sub DataWriteGetSub(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String)
+    Public Sub DataWriteGetSub(ByVal outfile As System.IO.StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetSub
         If HasPrimaryKey(TableName) = False Then Exit Sub
 
 
