@@ -19,8 +19,7 @@ Public Class MainFormTests
         Dim f As LayerGenMMX.MainForm = StartMainForm()
         Try
             Assert.True(f.pnlLanguageOptions.Visible AndAlso f.pnlDatabaseOptions.Visible AndAlso f.pnlLayergenOptions.Visible)
-            Dim found As Integer = If(Directory.Exists("Plugins"), Directory.GetFiles("Plugins", "*.dll").Length, 0)
-            Assert.Equal(found, f.cmbDatabaseType.Items.Count)
+            Assert.Equal({"SQL Server Plugin", "Microsoft Access Plugin"}, f.cmbDatabaseType.Items.Cast(Of String)())
         Finally
             f.Close()
         End Try
