@@ -51,6 +51,22 @@ Public Module Names
         Return String.Equals(a, b, StringComparison.OrdinalIgnoreCase)
     End Function
 
+    ''' <summary>Reads from the opening quote at i past its closing one; a doubled closing quote stands for itself.</summary>
+    Private Function ReadQuoted(ByVal sql As String, ByRef i As Integer, ByVal close As Char) As String
+        Dim sb As New StringBuilder()
+        i += 1
+        While i < sql.Length
+            If sql(i) = close Then
+                If i + 1 >= sql.Length OrElse sql(i + 1) <> close Then Exit While
+                i += 1
+            End If
+            sb.Append(sql(i))
+            i += 1
+        End While
+        i += 1
+        Return sb.ToString()
+    End Function
+
     ''' <summary>Splits T-SQL text into tokens, dropping comments and white space.</summary>
     Public Function Tokenize(ByVal sql As String) As List(Of Token)
         Dim tokens As New List(Of Token)
@@ -67,41 +83,10 @@ Public Module Names
                 Dim e As Integer = sql.IndexOf("*/", i + 2)
                 i = If(e < 0, sql.Length, e + 2)
             ElseIf c = "["c OrElse c = """"c Then
-                Dim close As Char = If(c = "["c, "]"c, """"c)
-                Dim sb As New StringBuilder()
-                i += 1
-                While i < sql.Length
-                    If sql(i) = close Then
-                        If i + 1 < sql.Length AndAlso sql(i + 1) = close Then
-                            sb.Append(close)
-                            i += 2
-                            Continue While
-                        End If
-                        i += 1
-                        Exit While
-                    End If
-                    sb.Append(sql(i))
-                    i += 1
-                End While
-                tokens.Add(New Token With {.Text = sb.ToString(), .Kind = "I"c})
+                tokens.Add(New Token With {.Text = ReadQuoted(sql, i, If(c = "["c, "]"c, """"c)), .Kind = "I"c})
             ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < sql.Length AndAlso sql(i + 1) = "'"c) Then
                 If c <> "'"c Then i += 1
-                Dim sb As New StringBuilder()
-                i += 1
-                While i < sql.Length
-                    If sql(i) = "'"c Then
-                        If i + 1 < sql.Length AndAlso sql(i + 1) = "'"c Then
-                            sb.Append("'"c)
-                            i += 2
-                            Continue While
-                        End If
-                        i += 1
-                        Exit While
-                    End If
-                    sb.Append(sql(i))
-                    i += 1
-                End While
-                tokens.Add(New Token With {.Text = sb.ToString(), .Kind = "S"c})
+                tokens.Add(New Token With {.Text = ReadQuoted(sql, i, "'"c), .Kind = "S"c})
             ElseIf Char.IsDigit(c) Then
                 Dim s As Integer = i
                 While i < sql.Length AndAlso (Char.IsDigit(sql(i)) OrElse sql(i) = "."c)
