@@ -125,7 +125,7 @@ Public Class Catalog
         Dim rs As New ResultSet("TABLE_NAME", "COLUMN_NAME", "KEY_SEQ:int")
         For Each t As SqlTable In Matching(tableName)
             For i As Integer = 0 To t.PrimaryKey.Count - 1
-                rs.Rows.Add(New Object() {t.Name, t.FindColumn(t.PrimaryKey(i)).Name, i + 1})
+                rs.Rows.Add(New Object() {t.Name, If(t.FindColumn(t.PrimaryKey(i))?.Name, t.PrimaryKey(i)), i + 1})
             Next
         Next
         Return rs
@@ -138,7 +138,7 @@ Public Class Catalog
                 If pkTableName IsNot Nothing AndAlso Not SameName(fk.RefTable, pkTableName) Then Continue For
                 Dim target As SqlTable = m_Schema.FindTable(fk.RefTable)
                 Dim refColumn As String = If(fk.RefColumn, If(target IsNot Nothing AndAlso target.PrimaryKey.Count > 0, target.PrimaryKey(0), Nothing))
-                rs.Rows.Add(New Object() {If(target IsNot Nothing, target.Name, fk.RefTable), refColumn, t.Name, t.FindColumn(fk.Column).Name, 1})
+                rs.Rows.Add(New Object() {If(target IsNot Nothing, target.Name, fk.RefTable), refColumn, t.Name, If(t.FindColumn(fk.Column)?.Name, fk.Column), 1})
             Next
         Next
         Return rs

@@ -325,6 +325,7 @@ Public Class Schema
                 Continue For
             End If
             ' The column named first supplies the type; an alias (last name, after AS or not) the name.
+            ' A plain column reference keeps the column's identity, an expression does not.
             Dim from As SqlColumn = Nothing
             For Each tk As Token In item
                 If from Is Nothing AndAlso source IsNot Nothing AndAlso tk.IsName() Then from = source.FindColumn(tk.Text)
@@ -334,7 +335,7 @@ Public Class Schema
             If from IsNot Nothing Then
                 col.TypeName = from.TypeName
                 col.TypeArgs = from.TypeArgs
-                col.IsIdentity = from.IsIdentity AndAlso item.Count <= 3
+                col.IsIdentity = from.IsIdentity AndAlso item.All(Function(tk) tk.Kind <> "P"c OrElse tk.Is_("."))
                 col.IsComputed = from.IsComputed
             End If
             view.Columns.Add(col)
