@@ -404,7 +404,6 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("             }")
         outfile.WriteLine("         }")
         outfile.WriteLine("        ")
-        outfile.WriteLine("#endregion")
         outfile.WriteLine("")
 
         dtbForeignKeys = GetForeignKeys(TableName)

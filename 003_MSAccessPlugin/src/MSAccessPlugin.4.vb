@@ -672,12 +672,12 @@ Partial Public Class MSAccessPlugin
             v = v & vbCrLf
             Outputfile.Write(Outputfile.NewLine)
             Outputfile.WriteLine("FROM " & tn)
-            v = v & "FROM " & tn & " WHERE (((" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & "']));"
+            v = v & "FROM " & tn & " WHERE (((" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & "']));"
             v = v & vbCrLf
 
             CreateProcedure("sp" & tn & "GetBy" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME"), v)
 
-            Outputfile.WriteLine("WHERE (((" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("PKCOLUMN_NAME") & "']));")
+            Outputfile.WriteLine("WHERE (((" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & "']));")
             Outputfile.WriteLine("")
             fkeycount = fkeycount + 1
         End While
@@ -717,7 +717,7 @@ Partial Public Class MSAccessPlugin
                New Object() {Nothing, Nothing, Nothing, Nothing})
 
         ' Column names are copied without underscores; CreateStoredProcedureFKs reads
-        ' PKCOLUMN_NAME from this table.
+        ' FKCOLUMN_NAME from this table.
         schemaTable2.Columns.Add("PKTABLE_NAME")
         schemaTable2.Columns.Add("PKCOLUMN_NAME")
         schemaTable2.Columns.Add("FKTABLE_NAME")
