@@ -21,7 +21,7 @@ Public Class Encryption64
             Dim enc As Encoding = Encoding.UTF8
             Return enc.GetString(ms.ToArray())
         Catch e As Exception
-            Return e.Message
+            Throw
         End Try
     End Function
 
@@ -37,7 +37,7 @@ Public Class Encryption64
             cs.FlushFinalBlock()
             Return Convert.ToBase64String(ms.ToArray())
         Catch e As Exception
-            Return e.Message
+            Throw
         End Try
     End Function
 

@@ -31,6 +31,7 @@ Public Class RegistryFunctions
             RKey = TheKey.OpenSubKey(Key)
             If RKey IsNot Nothing Then
                 Retval = CStr(RKey.GetValue(ValueName))
+                RKey.Close()
             End If
         Catch ex As Exception
             ErrInfo = ex.Message
@@ -73,6 +74,7 @@ Public Class RegistryFunctions
             End If
 
             MySubKey.SetValue(ValueName, Value)
+            MySubKey.Close()
             Return True
 
         Catch ex As Exception

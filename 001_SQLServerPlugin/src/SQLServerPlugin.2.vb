@@ -81,6 +81,7 @@ Partial Public Class SQLServerPlugin
             outfile.WriteLine("			conn.Open();")
             outfile.WriteLine("			cmd.ExecuteNonQuery();")
             outfile.WriteLine("		} catch (Exception ex) {")
+            outfile.WriteLine("			conn.Close();")
             outfile.WriteLine("			throw ex;")
             If m_SuppressComments = False Then
                 outfile.WriteLine("			// TODO: You may want to add code here to handle any kind")
@@ -139,6 +140,7 @@ Partial Public Class SQLServerPlugin
             outfile.WriteLine("			conn.Open();")
             outfile.WriteLine("			cmd.ExecuteNonQuery();")
             outfile.WriteLine("		} catch (Exception ex) {")
+            outfile.WriteLine("			conn.Close();")
             outfile.WriteLine("			throw ex;")
             If m_SuppressComments = False Then
                 outfile.WriteLine("			// TODO: You may want to add code here to handle any kind")
@@ -312,6 +314,7 @@ SaveSkipCode:
         outfile.WriteLine("					conn.Open();")
         outfile.WriteLine("					cmd.ExecuteNonQuery();")
         outfile.WriteLine("				} catch (Exception ex) {")
+        outfile.WriteLine("					conn.Close();")
         outfile.WriteLine("					throw ex;")
         If m_SuppressComments = False Then
             outfile.WriteLine("					// TODO: Write code here to handle any error that could occur.")
@@ -341,6 +344,7 @@ SaveSkipCode:
         outfile.WriteLine("					conn.Open();")
         outfile.WriteLine("					cmd.ExecuteNonQuery();")
         outfile.WriteLine("				} catch (Exception ex) {")
+        outfile.WriteLine("					conn.Close();")
         outfile.WriteLine("					throw ex;")
         If m_SuppressComments = False Then
             outfile.WriteLine("					// TODO: Write code here to handle any error that could occur.")
@@ -426,6 +430,7 @@ SaveSkipCode:
             outfile.WriteLine("			Conn.Close();")
             outfile.WriteLine("			return Table;")
             outfile.WriteLine("		} catch (Exception ex) {")
+            outfile.WriteLine("			Conn.Close();")
             outfile.WriteLine("			throw ex;")
             outfile.WriteLine("		}")
             outfile.WriteLine("		Conn.Close();")
@@ -481,6 +486,7 @@ SaveSkipCode:
         outfile.WriteLine("			conn.Close();")
         outfile.WriteLine("			return Table;")
         outfile.WriteLine("		} catch (Exception ex) {")
+        outfile.WriteLine("			conn.Close();")
         outfile.WriteLine("			throw ex;")
         If m_SuppressComments = False Then
             outfile.WriteLine("			// TODO: Add code here to catch any kind of error.")

@@ -146,7 +146,7 @@ Partial Public Class SQLServerPlugin
         ' The business class derives from the data-layer class for the same table and
         ' implements IBusiness. BusinessWriteImplementation writes the Rollback and Validate
         ' members that IBusiness requires.
-        outfile.WriteLine("public class " & SafeVBName(TableName) & " : DataLayer." & SafeCSName(TableName) & ", BusinessLayer.IBusiness")
+        outfile.WriteLine("public class " & SafeCSName(TableName) & " : DataLayer." & SafeCSName(TableName) & ", BusinessLayer.IBusiness")
         outfile.WriteLine("{")
         outfile.WriteLine("")
     End Sub
@@ -302,10 +302,9 @@ Partial Public Class SQLServerPlugin
                 outfile.WriteLine("")
                 outfile.WriteLine("            try {")
                 outfile.WriteLine("                j = " & TableName & "1." & MyFld.FieldName & ".CompareTo(" & TableName & "2." & MyFld.FieldName & ");")
-                ' Only results of exactly 1 and -1 are swapped. Any other value from
-                ' CompareTo, including 0, is returned unchanged.
-                outfile.WriteLine("                if (j==1) return -1;")
-                outfile.WriteLine("                if (j==-1) return 1;")
+                ' A positive result becomes -1 and a negative one 1. Only 0 is returned unchanged.
+                outfile.WriteLine("                if (j>0) return -1;")
+                outfile.WriteLine("                if (j<0) return 1;")
                 outfile.WriteLine("            } catch (Exception) {")
                 outfile.WriteLine("                j = 0;")
                 outfile.WriteLine("            }")

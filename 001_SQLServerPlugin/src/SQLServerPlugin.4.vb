@@ -186,7 +186,8 @@ Partial Public Class SQLServerPlugin
         End Get
     End Property
     Public Sub LGInitialize() Implements ILGSQLPlugin.LGInitialize
-        ' SQL auth is assumed until CreateLayersButtonPressed reads the radio button.
+        ' SQL auth is assumed until PluginSelected restores the saved choice or
+        ' CreateLayersButtonPressed reads the radio button.
         m_SQLAuthChecked = True
 
         AddGUIElements()
@@ -199,12 +200,12 @@ Partial Public Class SQLServerPlugin
         RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "UserName", _
                          CType(FetchControl("SQLServerPluginTextBox2"), TextBox).Text)
         RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Password", _
-                         CType(FetchControl("SQLServerPluginTextBox3"), TextBox).Text)
+                         Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(CType(FetchControl("SQLServerPluginTextBox3"), TextBox).Text), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
         RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Database", _
                          CType(FetchControl("SQLServerPluginTextBox4"), TextBox).Text)
         ' The value is stored as the text "True" or "False", which PluginSelected reads back. It
-        ' reflects the last CreateLayersButtonPressed call, or True if there was none since
-        ' LGInitialize.
+        ' reflects the last CreateLayersButtonPressed call, or else the choice PluginSelected
+        ' restored, or True if there was neither since LGInitialize.
         If m_SQLAuthChecked Then
             RegistryFunctions.WriteToRegistry(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "SqlAuth", "True")
         Else
@@ -221,6 +222,11 @@ Partial Public Class SQLServerPlugin
         tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "UserName", val)
         CType(FetchControl("SQLServerPluginTextBox2"), TextBox).Text = tmp
         tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Password", val)
+        Try
+            tmp = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(tmp), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As Exception
+            ' A password saved before it was protected is read back as it stands.
+        End Try
         CType(FetchControl("SQLServerPluginTextBox3"), TextBox).Text = tmp
         tmp = RegistryFunctions.RegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\", "Database", val)
         CType(FetchControl("SQLServerPluginTextBox4"), TextBox).Text = tmp
@@ -233,6 +239,7 @@ Partial Public Class SQLServerPlugin
         Else
             SQLAuthRB.Checked = True
         End If
+        m_SQLAuthChecked = SQLAuthRB.Checked
 
     End Sub
 

@@ -45,7 +45,7 @@ Partial Public Class SQLServerPlugin
         Dim AutoIns As String = ""
 
         ' When the table has no primary key, pk is Nothing. The select-by-key and delete
-        ' procedures are then skipped, and only insert, update, get-all and the foreign-key
+        ' procedures are then skipped, and only insert, get-all and the foreign-key
         ' procedures are written.
         Dim pk As String = GetPrimaryKey(TableName)
         Dim pkLen As UInt32
@@ -243,7 +243,7 @@ Partial Public Class SQLServerPlugin
                     End If
                     ' An identity key stays in the insert parameter list, but marked OUTPUT,
                     ' so the caller gets the new key back. It is filled by the "SET
-                    ' @key=@@identity" line written after the INSERT.
+                    ' @key=SCOPE_IDENTITY()" line written after the INSERT.
                     If oneField.FieldName = GetPrimaryKey(TableName) And IsPrimaryKeyIdentity(TableName) Then
                         outfile.Write(" OUTPUT")
                         AutoIns += " OUTPUT"
@@ -351,8 +351,8 @@ Partial Public Class SQLServerPlugin
             ' This applies only to identity keys. It assigns the OUTPUT parameter declared in
             ' the parameter list, so the two conditions must stay matched.
             If IsPrimaryKeyIdentity(TableName) Then
-                AutoIns += "SET @" & GetPrimaryKey(TableName) & "=@@identity" & vbCrLf
-                outfile.WriteLine("SET @" & GetPrimaryKey(TableName) & "=@@identity")
+                AutoIns += "SET @" & GetPrimaryKey(TableName) & "=SCOPE_IDENTITY()" & vbCrLf
+                outfile.WriteLine("SET @" & GetPrimaryKey(TableName) & "=SCOPE_IDENTITY()")
             End If
 
             If AutoInsert Then AutoInsertWrite(AutoIns)
@@ -367,6 +367,10 @@ Partial Public Class SQLServerPlugin
             outfile.WriteLine("")
             outfile.WriteLine("")
 
+        End If
+
+        ' The update procedure matches on the primary key, so a table without one gets none.
+        If IsView(TableName) = False And Not pk Is Nothing Then
             AutoIns = ""
 
             AutoIns = "if exists (select * from dbo.sysobjects where id = object_id(N'[dbo].[" & GetStoredProcedureName(TableName, ProcedureTypes.Update) & "]') and OBJECTPROPERTY(id, N'IsProcedure') = 1)" & vbCrLf

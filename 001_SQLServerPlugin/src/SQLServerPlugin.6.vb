@@ -379,7 +379,7 @@ Partial Public Class SQLServerPlugin
         ElseIf TypeName = "text" Then
             Return OleDbType.LongVarChar
         ElseIf TypeName = "ntext" Then
-            Return OleDbType.VarWChar
+            Return OleDbType.LongVarWChar
         ElseIf TypeName = "smallint" Then
             Return OleDbType.SmallInt
         ElseIf TypeName = "sql_variant" Then
@@ -589,6 +589,7 @@ Partial Public Class SQLServerPlugin
         OutFile.WriteLine(vbTab & vbTab & vbTab & "conn.Close()")
         OutFile.WriteLine(vbTab & vbTab & vbTab & "Return Table")
         OutFile.WriteLine(vbTab & vbTab & "Catch ex As Exception")
+        OutFile.WriteLine(vbTab & vbTab & vbTab & "Conn.Close()")
         OutFile.WriteLine(vbTab & vbTab & vbTab & "Throw ex")
         OutFile.WriteLine(vbTab & vbTab & "End Try")
         OutFile.WriteLine(vbTab & vbTab & "Conn.Close()")

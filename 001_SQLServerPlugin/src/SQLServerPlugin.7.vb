@@ -561,6 +561,7 @@ Partial Public Class SQLServerPlugin
 			outfile.WriteLine(vbTab & vbTab & vbTab & "' Possibility number one: The SQL Server is down or cannot be accessed for some reason")
 			outfile.WriteLine(vbTab & vbTab & vbTab & "' or possibility number two: The stored procedure can not be found")
 		End If
+		outfile.WriteLine(vbTab & vbTab & vbTab & "conn.Close()")
 		outfile.WriteLine(vbTab & vbTab & vbTab & "Throw ex")
 		outfile.WriteLine(vbTab & vbTab & "End Try")
 		' SqlDataAdapter.Fill leaves a connection open when it was already open before the call,

@@ -103,6 +103,7 @@ Partial Public Class SQLServerPlugin
         outfile.WriteLine("			conn.Open()")
         outfile.WriteLine("			cmd.ExecuteNonQuery()")
         outfile.WriteLine("		Catch ex As Exception")
+        outfile.WriteLine("			conn.Close()")
         outfile.WriteLine("			Throw ex")
         If m_SuppressComments = False Then
             outfile.WriteLine("			' TODO: You may want to add code here to handle any kind")
@@ -276,6 +277,7 @@ nexit:
         outfile.WriteLine("					conn.Open()")
         outfile.WriteLine("					cmd.ExecuteNonQuery()")
         outfile.WriteLine("				Catch ex As Exception")
+        outfile.WriteLine("					conn.Close()")
         outfile.WriteLine("					Throw ex")
         If m_SuppressComments = False Then
             outfile.WriteLine("					' TODO: Write code here to handle any error that could occur.")
@@ -305,6 +307,7 @@ nexit:
         outfile.WriteLine("					conn.Open()")
         outfile.WriteLine("					cmd.ExecuteNonQuery()")
         outfile.WriteLine("				Catch ex As Exception")
+        outfile.WriteLine("					conn.Close()")
         outfile.WriteLine("					Throw ex")
         If m_SuppressComments = False Then
             outfile.WriteLine("					' TODO: Write code here to handle any error that could occur.")
@@ -385,6 +388,7 @@ nexit:
             outfile.WriteLine("			conn.Close()")
             outfile.WriteLine("			Return Table")
             outfile.WriteLine("		Catch ex As Exception")
+            outfile.WriteLine("			Conn.Close()")
             outfile.WriteLine("			Throw ex")
             outfile.WriteLine("		End Try")
             outfile.WriteLine("		Conn.Close()")
@@ -436,6 +440,7 @@ nexit:
         outfile.WriteLine("			conn.Close()")
         outfile.WriteLine("			Return Table")
         outfile.WriteLine("		Catch ex As Exception")
+        outfile.WriteLine("			conn.Close()")
         outfile.WriteLine("			Throw ex")
         If m_SuppressComments = False Then
             outfile.WriteLine("			' TODO: Add code here to catch any kind of error.")
@@ -687,8 +692,8 @@ nexit:
                     outfile.WriteLine("            Try")
                     outfile.WriteLine("                j = " & TableName & "1." & SafeVBName(field.FieldName) & ".CompareTo(" & TableName & "2." & SafeVBName(field.FieldName) & ")")
                     If descending Then
-                        outfile.WriteLine("                If j = 1 Then Return -1")
-                        outfile.WriteLine("                If j = -1 Then Return 1")
+                        outfile.WriteLine("                If j > 0 Then Return -1")
+                        outfile.WriteLine("                If j < 0 Then Return 1")
                     End If
                     outfile.WriteLine("            Catch ex As Exception")
                     outfile.WriteLine("                j = 0")

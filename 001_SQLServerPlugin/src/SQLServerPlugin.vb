@@ -132,6 +132,7 @@ Partial Public Class SQLServerPlugin
         OutFile.WriteLine(vbTab & vbTab & vbTab & "Conn.Close();")
         OutFile.WriteLine(vbTab & vbTab & vbTab & "return Table;")
         OutFile.WriteLine(vbTab & vbTab & "} catch (Exception ex) {")
+        OutFile.WriteLine(vbTab & vbTab & vbTab & "Conn.Close();")
         OutFile.WriteLine(vbTab & vbTab & vbTab & "throw ex;")
         OutFile.WriteLine(vbTab & vbTab & "}")
         OutFile.WriteLine(vbTab & vbTab & "Conn.Close();")
@@ -673,6 +674,7 @@ Partial Public Class SQLServerPlugin
             outfile.WriteLine(vbTab & vbTab & vbTab & "// Possibility number one: The SQL Server is down or cannot be accessed for some reason")
             outfile.WriteLine(vbTab & vbTab & vbTab & "// or possibility number two: The stored procedure can not be found")
         End If
+        outfile.WriteLine(vbTab & vbTab & vbTab & "conn.Close();")
         outfile.WriteLine(vbTab & vbTab & vbTab & "throw ex;")
         outfile.WriteLine(vbTab & vbTab & "}")
         outfile.WriteLine(vbTab & vbTab & "conn.Close();")

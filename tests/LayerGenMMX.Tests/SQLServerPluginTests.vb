@@ -78,6 +78,7 @@ Public Class SQLServerPluginTests
         Assert.Equal(6, f.pnlPluginControls.Controls.OfType(Of TextBox).Count() + f.pnlPluginControls.Controls.OfType(Of RadioButton).Count())
         CreateLayers(f, {"Codes"})
         f.Close()
+        Assert.NotEqual("secret", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Brass Technologies\LayerGen MMX\SQL Server Plugin\").GetValue("Password"))
 
         f = New LayerGenMMX.MainForm()
         f.Show()
@@ -96,7 +97,7 @@ Public Class SQLServerPluginTests
         Dim listed As New List(Of String)
         Dim messages As List(Of String) = CreateLayers(f, {"Customers", "Orders", "Notes"}, listed:=listed)
         f.Close()
-        Assert.Equal({"Codes", "CustomerNames", "Customers", "Notes", "Orders"}, listed)
+        Assert.Equal({"Codes", "CustomerNames", "Customers", "Event", "Notes", "Orders"}, listed)
         Assert.Equal({"Table Notes has no primary key. Skipping", "Layers created!"}, messages)
         Assert.Equal({"CustomersBusiness.CS", "CustomersBusinessCustom.CS", "CustomersData.CS", "CustomersDataCustom.CS", "Interfaces.CS",
                       "OrdersBusiness.CS", "OrdersBusinessCustom.CS", "OrdersData.CS", "OrdersDataCustom.CS", "Procedures.SQL", "Universal.CS"}, Written())
@@ -106,6 +107,7 @@ Public Class SQLServerPluginTests
         Assert.Contains("public static DataTable GetByCustomerID(", data)
         Assert.Contains("public void GetByCustomerID(int CustomerID)", Read("OrdersBusiness.CS"))
         Assert.Contains("public partial class Orders", Read("OrdersDataCustom.CS"))
+        Assert.DoesNotMatch("catch \(Exception ex\) \{\s*throw ex;", data)
         Dim procedures As String = Read("Procedures.SQL")
         For Each name As String In {"spCustomersSelect", "spCustomersInsert", "spOrdersUpdate", "spOrdersDelete", "spOrdersGetAll", "spOrdersGetByCustomerID"}
             Assert.Contains("CREATE PROCEDURE " & name, procedures)
@@ -201,7 +203,7 @@ Public Class SQLServerPluginTests
     <Fact>
     Public Sub TypesIdentityKeysAndKeywordNamesFollowTheSchema()
         Dim f As LayerGenMMX.MainForm = StartWithPlugin("C#")
-        CreateLayers(f, {"Customers", "Orders", "Codes"})
+        CreateLayers(f, {"Customers", "Orders", "Codes", "Event"})
         Dim orders As String = Read("OrdersData.CS")
         For Each member As String In {"int m_OrderID", "Decimal m_Total", "DateTime m_Placed", "byte[] m_Photo"}
             Assert.Contains("protected " & member & ";", orders)
@@ -211,11 +213,13 @@ Public Class SQLServerPluginTests
         Assert.DoesNotContain("Sort_Photo", collection)
         Dim procedures As String = Read("Procedures.SQL")
         Assert.Contains("@CustomerID Int OUTPUT", procedures)
-        Assert.Contains("SET @OrderID=@@identity", procedures)
-        Assert.DoesNotContain("SET @Code=@@identity", procedures)
+        Assert.Contains("SET @OrderID=SCOPE_IDENTITY()", procedures)
+        Assert.DoesNotContain("SET @Code=SCOPE_IDENTITY()", procedures)
         Assert.Contains("@Code Char(3)", procedures)
+        Assert.DoesNotContain("NText(", procedures)
         Assert.DoesNotContain("@Tax", procedures)
         Assert.Contains("public string @Class", Read("CustomersData.CS"))
+        Assert.Contains("public class @Event : DataLayer.@Event", Read("EventBusiness.CS"))
         f.cmbLanguage.SelectedItem = "VB.NET"
         CreateLayers(f, {"Customers"})
         f.Close()

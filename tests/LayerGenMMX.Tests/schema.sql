@@ -17,7 +17,9 @@ CREATE TABLE [dbo].[Orders] (
     CONSTRAINT [FK_Orders_Customers] FOREIGN KEY ([CustomerID]) REFERENCES [dbo].[Customers] ([CustomerID])
 )
 GO
-CREATE TABLE [dbo].[Codes] ([Code] [char](3) NOT NULL PRIMARY KEY, [Label] [nvarchar](20) NULL)
+CREATE TABLE [dbo].[Codes] ([Code] [char](3) NOT NULL PRIMARY KEY, [Label] [nvarchar](20) NULL, [Remark] [ntext] NULL)
+GO
+CREATE TABLE [dbo].[Event] ([EventID] [int] NOT NULL PRIMARY KEY)
 GO
 CREATE TABLE [dbo].[Notes] ([Body] [ntext] NULL)
 GO
