@@ -284,7 +284,7 @@ Partial Public Class SQLServerPlugin
                 outfile.WriteLine("            try {")
                 ' Any exception thrown by the property or by CompareTo, for example a null
                 ' value, makes the pair compare as equal.
-                outfile.WriteLine("                return " & TableName & "1." & MyFld.FieldName & ".CompareTo(" & TableName & "2." & MyFld.FieldName & ");")
+                outfile.WriteLine("                return " & TableName & "1." & SafeCSName(MyFld.FieldName) & ".CompareTo(" & TableName & "2." & SafeCSName(MyFld.FieldName) & ");")
                 outfile.WriteLine("            } catch (Exception) {")
                 outfile.WriteLine("                return 0;")
                 outfile.WriteLine("            }")
@@ -301,7 +301,7 @@ Partial Public Class SQLServerPlugin
                 outfile.WriteLine("            int j = 0;")
                 outfile.WriteLine("")
                 outfile.WriteLine("            try {")
-                outfile.WriteLine("                j = " & TableName & "1." & MyFld.FieldName & ".CompareTo(" & TableName & "2." & MyFld.FieldName & ");")
+                outfile.WriteLine("                j = " & TableName & "1." & SafeCSName(MyFld.FieldName) & ".CompareTo(" & TableName & "2." & SafeCSName(MyFld.FieldName) & ");")
                 ' A positive result becomes -1 and a negative one 1. Only 0 is returned unchanged.
                 outfile.WriteLine("                if (j>0) return -1;")
                 outfile.WriteLine("                if (j<0) return 1;")

@@ -327,6 +327,8 @@ Partial Public Class SQLServerPlugin
 
 				outfile.WriteLine(vbTab & vbTab & "Set(ByVal value As BusinessLayer." & CType(thisRow("PKTABLE_NAME"), String) & ")")
 				outfile.WriteLine(vbTab & vbTab & vbTab & "Me.my" & CType(thisRow("FKCOLUMN_NAME"), String) & " = value")
+				outfile.WriteLine(vbTab & vbTab & vbTab & "If Not value Is Nothing Then Me.m_" & CType(thisRow("FKCOLUMN_NAME"), String) & " = value." & SafeVBName(CType(thisRow("PKCOLUMN_NAME"), String)))
+				outfile.WriteLine(vbTab & vbTab & vbTab & "Me.m_IsDirty = True")
 				outfile.WriteLine(vbTab & vbTab & "End Set")
 
 				outfile.WriteLine(vbTab & "End Property")
@@ -547,6 +549,7 @@ Partial Public Class SQLServerPlugin
 		' When the procedure returns no table or no rows, Fill is not called. The object then
 		' keeps default member values while m_IsUpdate stays True from the constructor. Only the
 		' first row is ever used.
+		outfile.WriteLine(vbTab & vbTab & vbTab & "m_IsUpdate = False")
 		outfile.WriteLine(vbTab & vbTab & vbTab & "If ds.Tables.Count > 0 Then")
 		outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & "If ds.Tables(0).Rows.Count > 0 Then")
 		outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "Fill(ds.Tables(0).Rows(0))")

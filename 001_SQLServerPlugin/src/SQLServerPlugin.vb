@@ -305,8 +305,7 @@ Partial Public Class SQLServerPlugin
                 outfile.WriteLine(vbTab & vbTab & "// The m_IsUpdate flag holds weather we are doing an insert or an update")
                 outfile.WriteLine(vbTab & vbTab & "// Since no primary key was passed, this is not an update. Its an insert.")
             End If
-            ' m_IsUpdate is set before Get runs. If Get finds no matching row, Fill is never
-            ' called and the flag stays true.
+            ' m_IsUpdate is set before Get runs. If Get finds no matching row, Get clears it.
             outfile.WriteLine(vbTab & vbTab & "m_IsUpdate = true;")
             If Not m_SuppressComments Then
                 outfile.WriteLine(vbTab & vbTab & "// Call SetConnectionString() to set our connection string")
@@ -455,10 +454,10 @@ Partial Public Class SQLServerPlugin
                     outfile.WriteLine(vbTab & vbTab & vbTab & "return this.my" & _
                       CStr(dtrRow("FKCOLUMN_NAME")) & ";")
                     outfile.WriteLine(vbTab & vbTab & "}")
-                    ' The setter replaces only the cached object; the foreign key column value is
-                    ' left unchanged.
+                    ' The setter replaces the cached object and takes its key into the foreign key
+                    ' column, so the next Save writes the new relation.
                     outfile.WriteLine(vbTab & vbTab & "set { this.my" & _
-                      CStr(dtrRow("FKCOLUMN_NAME")) & " = value; }")
+                      CStr(dtrRow("FKCOLUMN_NAME")) & " = value; if (value != null) this.m_" & CStr(dtrRow("FKCOLUMN_NAME")) & " = value." & SafeCSName(CStr(dtrRow("PKCOLUMN_NAME"))) & "; this.m_IsDirty = true; }")
                     outfile.WriteLine(vbTab & "}")
                     outfile.WriteLine("")
                 Next
@@ -661,6 +660,7 @@ Partial Public Class SQLServerPlugin
         outfile.WriteLine("")
         ' Only the first row of the first result set is used. With no row, Fill is not called and
         ' the members keep their defaults.
+        outfile.WriteLine(vbTab & vbTab & vbTab & "m_IsUpdate = false;")
         outfile.WriteLine(vbTab & vbTab & vbTab & "if (ds.Tables.Count > 0) {")
         outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & "if (ds.Tables[0].Rows.Count > 0) {")
         outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "Fill(ds.Tables[0].Rows[0]);")

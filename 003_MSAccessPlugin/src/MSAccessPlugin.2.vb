@@ -91,6 +91,7 @@ Partial Public Class MSAccessPlugin
             outfile.WriteLine("			conn.Open();")
             outfile.WriteLine("			cmd.ExecuteNonQuery();")
             outfile.WriteLine("		} catch (Exception ex) {")
+            outfile.WriteLine("			conn.Close();")
             outfile.WriteLine("			throw ex;")
             If (m_SuppressComments = False) Then
                 outfile.WriteLine("			// TODO: You may want to add code here to handle any kind")
@@ -151,6 +152,7 @@ Partial Public Class MSAccessPlugin
             outfile.WriteLine("			conn.Open();")
             outfile.WriteLine("			cmd.ExecuteNonQuery();")
             outfile.WriteLine("		} catch (Exception ex) {")
+            outfile.WriteLine("			conn.Close();")
             outfile.WriteLine("			throw ex;")
             If (m_SuppressComments = False) Then
                 outfile.WriteLine("			// TODO: You may want to add code here to handle any kind")
@@ -298,18 +300,19 @@ Partial Public Class MSAccessPlugin
         If (m_SuppressComments = False) Then
             outfile.WriteLine("			// Test to see if we are updating or inserting")
         End If
-        ' Both branches share the parameters added above. Only the update branch appends the
-        ' primary key.
+        ' Both branches share the parameters added above. Only the update branch appends an
+        ' identity primary key.
         outfile.WriteLine("			if (m_IsUpdate == true) {")
         outfile.Write("				storedProcedure = " & """" & GetStoredProcedureName(TableName, ProcedureTypes.Update) & """")
         outfile.WriteLine(";")
         outfile.WriteLine("				cmd.CommandText = storedProcedure;")
         outfile.WriteLine("")
 
-        ' OleDb binds stored procedure parameters by position, not by name. On update the key
-        ' parameter is added after every field parameter, so the Access update query must declare
-        ' the key as its last parameter.
-        If (HasPrimary = True) Then
+        ' OleDb binds stored procedure parameters by position, not by name. An identity key is
+        ' left out of the field parameters, so on update it is added after them, as the last
+        ' parameter of the Access update query. Any other key is already among the field
+        ' parameters, and the query reads it again under the same name.
+        If (HasPrimary = True) AndAlso IsIdentityField(TableName, GetPrimaryKey(TableName)) Then
             outfile.Write("			cmd.Parameters.Add(""")
             outfile.WriteLine(GetPrimaryKey(TableName) & """, System.Data.OleDb.OleDbType." & GetOLEDBType(TableName, GetPrimaryKey(TableName)) & ");")
             outfile.Write("				cmd.Parameters[""" & GetPrimaryKey(TableName))
@@ -320,6 +323,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("					conn.Open();")
         outfile.WriteLine("					cmd.ExecuteNonQuery();")
         outfile.WriteLine("				} catch (Exception ex) {")
+        outfile.WriteLine("					conn.Close();")
         outfile.WriteLine("					throw ex;")
         If (m_SuppressComments = False) Then
             outfile.WriteLine("					// TODO: Write code here to handle any error that could occur.")
@@ -340,6 +344,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("					conn.Open();")
         outfile.WriteLine("					cmd.ExecuteNonQuery();")
         outfile.WriteLine("				} catch (Exception ex) {")
+        outfile.WriteLine("					conn.Close();")
         outfile.WriteLine("					throw ex;")
         If (m_SuppressComments = False) Then
             outfile.WriteLine("					// TODO: Write code here to handle any error that could occur.")
@@ -425,6 +430,7 @@ Partial Public Class MSAccessPlugin
             outfile.WriteLine("			Conn.Close();")
             outfile.WriteLine("			return Table;")
             outfile.WriteLine("		} catch (Exception ex) {")
+            outfile.WriteLine("			Conn.Close();")
             outfile.WriteLine("			throw ex;")
             outfile.WriteLine("		}")
             outfile.WriteLine("		Conn.Close();")
@@ -476,6 +482,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("			conn.Close();")
         outfile.WriteLine("			return Table;")
         outfile.WriteLine("		} catch (Exception ex) {")
+        outfile.WriteLine("			conn.Close();")
         outfile.WriteLine("			throw ex;")
         If (m_SuppressComments = False) Then
             outfile.WriteLine("			// TODO: Add code here to catch any kind of error.")

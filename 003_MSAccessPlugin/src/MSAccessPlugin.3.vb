@@ -261,7 +261,7 @@ Partial Public Class MSAccessPlugin
                 outfile.WriteLine("            BusinessLayer.{0} {0}2 = (BusinessLayer.{0})y;", TableName)
                 outfile.WriteLine("")
                 outfile.WriteLine("            try {")
-                outfile.WriteLine("                return {0}1.{2}.CompareTo({0}2.{1});", _
+                outfile.WriteLine("                return {0}1.{2}.CompareTo({0}2.{2});", _
                                   TableName, field.FieldName, SafeCSName(field.FieldName))
                 outfile.WriteLine("            } catch (Exception) {")
                 outfile.WriteLine("                return 0;")
@@ -279,10 +279,10 @@ Partial Public Class MSAccessPlugin
                 outfile.WriteLine("            int j = 0;")
                 outfile.WriteLine("")
                 outfile.WriteLine("            try {")
-                outfile.WriteLine("                j = {0}1.{2}.CompareTo({0}2.{1});", _
+                outfile.WriteLine("                j = {0}1.{2}.CompareTo({0}2.{2});", _
                                   TableName, field.FieldName, SafeCSName(field.FieldName))
-                outfile.WriteLine("                if (j==1) return -1;")
-                outfile.WriteLine("                if (j==-1) return 1;")
+                outfile.WriteLine("                if (j>0) return -1;")
+                outfile.WriteLine("                if (j<0) return 1;")
                 outfile.WriteLine("            } catch (Exception) {")
                 outfile.WriteLine("                j = 0;")
                 outfile.WriteLine("            }")

@@ -435,7 +435,9 @@ Partial Public Class MSAccessPlugin
             End If
         Next
 
-        ' Every press creates and opens a new connection from the current file name.
+        ' Every press closes the previous connection, then creates and opens a new one from the
+        ' current file name.
+        If Not SqlConnection Is Nothing Then SqlConnection.Close()
         SqlConnection = New OleDbConnection(GetConnectionString)
         SqlConnection.Open()
     End Sub
@@ -511,6 +513,10 @@ Partial Public Class MSAccessPlugin
     Protected Sub CreateStoredProcedureInsert(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
         Dim valuecount As Integer = 0
         Dim FieldCount As Integer = Fields.Count
+        ' The lists end at the last field that is not an identity field.
+        Do While FieldCount > 1 AndAlso IsIdentityField(tn, Fields.LGField(FieldCount - 1).FieldName)
+            FieldCount -= 1
+        Loop
 
         Dim fc As Integer
         Dim v As String = "INSERT INTO " & tn & " ("
@@ -563,6 +569,10 @@ Partial Public Class MSAccessPlugin
     Protected Sub CreateStoredProcedureUpdate(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
         Dim valuecount As Integer = 0
         Dim FieldCount As Integer = Fields.Count
+        ' The SET list ends at the last field that is not an identity field.
+        Do While FieldCount > 1 AndAlso IsIdentityField(tn, Fields.LGField(FieldCount - 1).FieldName)
+            FieldCount -= 1
+        Loop
 
         Dim fc As Integer
         Dim v As String = "UPDATE " & tn & " SET "

@@ -143,6 +143,7 @@ Partial Public Class MSAccessPlugin
 		OutFile.WriteLine(vbTab & vbTab & vbTab & "conn.Close()")
 		OutFile.WriteLine(vbTab & vbTab & vbTab & "Return Table")
 		OutFile.WriteLine(vbTab & vbTab & "Catch ex As Exception")
+		OutFile.WriteLine(vbTab & vbTab & vbTab & "Conn.Close()")
 		OutFile.WriteLine(vbTab & vbTab & vbTab & "Throw ex")
 		OutFile.WriteLine(vbTab & vbTab & "End Try")
 		OutFile.WriteLine(vbTab & vbTab & "Conn.Close()")
@@ -164,6 +165,7 @@ Partial Public Class MSAccessPlugin
 		' that metadata, including the IsAutoIncrement flag used below.
 		reader = cmd.ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly)
 		dt = reader.GetSchemaTable()
+		reader.Close()
 
 		' Gather the info
 
@@ -236,19 +238,19 @@ Partial Public Class MSAccessPlugin
 
 			' Each type named in these checks gets a fixed byte size as its length, replacing
 			' whatever CHARACTER_MAXIMUM_LENGTH held.
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "int" Then
+			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "integer" Then
 				dr("LENGTH") = 4
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "bigint" Or GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "float" Then
+			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "bigint" Or GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "double" Then
 				dr("LENGTH") = 8
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "datetime" Then
+			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "date" Then
 				dr("LENGTH") = 16
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "bit" Then
+			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "boolean" Then
 				dr("LENGTH") = 1
 			End If
 

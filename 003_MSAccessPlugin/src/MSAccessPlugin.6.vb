@@ -125,7 +125,7 @@ Partial Public Class MSAccessPlugin
                 outfile.WriteLine(vbTab & vbTab & "' Since no primary key was passed, this is not an update. Its an insert.")
             End If
             ' m_IsUpdate is set before Get runs. Fill clears it again if reading the primary key
-            ' column fails, and if no row is found it stays True.
+            ' column fails, and Get clears it if no row is found.
             outfile.WriteLine(vbTab & vbTab & "m_IsUpdate = True")
 
             If m_SuppressComments = False Then
@@ -251,6 +251,8 @@ Partial Public Class MSAccessPlugin
                     outfile.WriteLine(vbTab & vbTab & "End Get")
                     outfile.WriteLine(vbTab & vbTab & "Set(ByVal value As BusinessLayer." & CStr(foreignKey("PKTABLE_NAME")) & ")")
                     outfile.WriteLine(vbTab & vbTab & vbTab & "Me.my" & CStr(foreignKey("FKCOLUMN_NAME")) & " = value")
+                    outfile.WriteLine(vbTab & vbTab & vbTab & "If Not value Is Nothing Then Me.m_" & CStr(foreignKey("FKCOLUMN_NAME")) & " = value." & SafeVBName(CStr(foreignKey("PKCOLUMN_NAME"))))
+                    outfile.WriteLine(vbTab & vbTab & vbTab & "Me.m_IsDirty = True")
                     outfile.WriteLine(vbTab & vbTab & "End Set")
                     outfile.WriteLine(vbTab & "End Property")
                     outfile.WriteLine("")
@@ -456,6 +458,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("")
         ' A missing result set or zero rows is not treated as an error. Fill is skipped and the
         ' members keep their defaults.
+        outfile.WriteLine(vbTab & vbTab & vbTab & "m_IsUpdate = False")
         outfile.WriteLine(vbTab & vbTab & vbTab & "If ds.Tables.Count > 0 Then")
         outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & "If ds.Tables(0).Rows.Count > 0 Then")
         outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "Fill(ds.Tables(0).Rows(0))")
@@ -469,6 +472,7 @@ Partial Public Class MSAccessPlugin
             outfile.WriteLine(vbTab & vbTab & vbTab & "' Possibility number one: The SQL Server is down or cannot be accessed for some reason")
             outfile.WriteLine(vbTab & vbTab & vbTab & "' or possibility number two: The stored procedure can not be found")
         End If
+        outfile.WriteLine(vbTab & vbTab & vbTab & "conn.Close()")
         outfile.WriteLine(vbTab & vbTab & vbTab & "Throw ex")
         outfile.WriteLine(vbTab & vbTab & "End Try")
         outfile.WriteLine(vbTab & vbTab & "conn.Close()")
@@ -558,6 +562,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine(vbTab & vbTab & vbTab & "conn.Open()")
         outfile.WriteLine(vbTab & vbTab & vbTab & "cmd.ExecuteNonQuery()")
         outfile.WriteLine(vbTab & vbTab & "Catch ex As Exception")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "conn.Close()")
         outfile.WriteLine(vbTab & vbTab & vbTab & "Throw ex")
         If m_SuppressComments = False Then
             outfile.WriteLine(vbTab & vbTab & vbTab & "' TODO: You may want to add code here to handle any kind")

@@ -144,10 +144,10 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "storedProcedure = """ & GetStoredProcedureName(TableName, ProcedureTypes.Update) & """")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "cmd.CommandText = storedProcedure")
         outfile.WriteLine("")
-        ' The key parameter is added after every field parameter. The update procedure must
-        ' take its parameters in that order, because OLE DB binds command parameters by
-        ' position rather than by name.
-        If (HasPrimaryKey) Then
+        ' An identity key parameter is added after every field parameter. The update procedure
+        ' must take its parameters in that order, because OLE DB binds command parameters by
+        ' position rather than by name. Any other key is already among the field parameters.
+        If (HasPrimaryKey) AndAlso IsIdentityField(TableName, GetPrimaryKey(TableName)) Then
             outfile.Write("" & Chr(9) & Chr(9) & Chr(9) & "cmd.Parameters.Add(""")
             outfile.WriteLine(Me.GetPrimaryKey(TableName) + """, OleDb.OleDbType." + Me.GetOLEDBType(TableName, Me.GetPrimaryKey(TableName)) + ")")
             outfile.Write("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "cmd.Parameters(""" & Me.GetPrimaryKey(TableName))
@@ -157,6 +157,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "conn.Open()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "cmd.ExecuteNonQuery()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "Catch ex As Exception")
+        outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "conn.Close()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "Throw ex")
         If Not (m_SuppressComments) Then
             outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "' TODO: Write code here to handle any error that could occur.")
@@ -177,6 +178,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "conn.Open()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "cmd.ExecuteNonQuery()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "Catch ex As Exception")
+        outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "conn.Close()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "Throw ex")
         If Not (m_SuppressComments) Then
             outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & Chr(9) & Chr(9) & "' TODO: Write code here to handle any error that could occur.")
@@ -266,6 +268,7 @@ Partial Public Class MSAccessPlugin
             outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "conn.Close()")
             outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "Return Table")
             outfile.WriteLine("" & Chr(9) & Chr(9) & "Catch ex As Exception")
+            outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "Conn.Close()")
             outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "Throw ex")
             outfile.WriteLine("" & Chr(9) & Chr(9) & "End Try")
             outfile.WriteLine("" & Chr(9) & Chr(9) & "Conn.Close()")
@@ -320,6 +323,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "conn.Close()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "Return Table")
         outfile.WriteLine("" & Chr(9) & Chr(9) & "Catch ex As Exception")
+        outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "conn.Close()")
         outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "Throw ex")
         If Not (m_SuppressComments) Then
             outfile.WriteLine("" & Chr(9) & Chr(9) & Chr(9) & "' TODO: Add code here to catch any kind of error.")

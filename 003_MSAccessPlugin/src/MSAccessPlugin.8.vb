@@ -77,7 +77,7 @@ Partial Public Class MSAccessPlugin : Implements ILGCSPlugin : Implements ILGSQL
                 outfile.WriteLine("            Dim " + TableName + "2 As BusinessLayer." + TableName + " = CType(y, BusinessLayer." + TableName + ")")
                 outfile.WriteLine("")
                 outfile.WriteLine("            Try")
-                outfile.WriteLine("                Return " + TableName + "1." + SafeVBName(field.FieldName) + ".CompareTo(" + TableName + "2." + field.FieldName + ")")
+                outfile.WriteLine("                Return " + TableName + "1." + SafeVBName(field.FieldName) + ".CompareTo(" + TableName + "2." + SafeVBName(field.FieldName) + ")")
                 outfile.WriteLine("            Catch ex As Exception")
                 outfile.WriteLine("                Return 0")
                 outfile.WriteLine("            End Try")
@@ -93,9 +93,9 @@ Partial Public Class MSAccessPlugin : Implements ILGCSPlugin : Implements ILGSQL
                 outfile.WriteLine("            Dim j As Integer")
                 outfile.WriteLine("")
                 outfile.WriteLine("            Try")
-                outfile.WriteLine("                j = " + TableName + "1." + SafeVBName(field.FieldName) + ".CompareTo(" + TableName + "2." + field.FieldName + ")")
-                outfile.WriteLine("                If j = 1 Then Return -1")
-                outfile.WriteLine("                If j = -1 Then Return 1")
+                outfile.WriteLine("                j = " + TableName + "1." + SafeVBName(field.FieldName) + ".CompareTo(" + TableName + "2." + SafeVBName(field.FieldName) + ")")
+                outfile.WriteLine("                If j > 0 Then Return -1")
+                outfile.WriteLine("                If j < 0 Then Return 1")
                 outfile.WriteLine("            Catch ex As Exception")
                 outfile.WriteLine("                j=0")
                 outfile.WriteLine("            End Try")
@@ -364,7 +364,7 @@ Public Class Encryption64
             Dim textEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
             Return textEncoding.GetString(ms.ToArray())
         Catch e As Exception
-            Return e.Message
+            Throw
         End Try
     End Function
 
@@ -382,7 +382,7 @@ Public Class Encryption64
             cs.FlushFinalBlock()
             Return Convert.ToBase64String(ms.ToArray())
         Catch e As Exception
-            Return e.Message
+            Throw
         End Try
     End Function
 End Class

@@ -111,6 +111,7 @@ Partial Public Class MSAccessPlugin
         OutFile.WriteLine(vbTab & vbTab & vbTab & "Conn.Close();")
         OutFile.WriteLine(vbTab & vbTab & vbTab & "return Table;")
         OutFile.WriteLine(vbTab & vbTab & "} catch (Exception ex) {")
+        OutFile.WriteLine(vbTab & vbTab & vbTab & "Conn.Close();")
         OutFile.WriteLine(vbTab & vbTab & vbTab & "throw ex;")
         OutFile.WriteLine(vbTab & vbTab & "}")
         OutFile.WriteLine(vbTab & vbTab & "Conn.Close();")
@@ -244,8 +245,7 @@ Partial Public Class MSAccessPlugin
             If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & "// The m_IsUpdate flag holds weather we are doing an insert or an update")
             If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & "// Since no primary key was passed, this is not an update. Its an insert.")
             ' The flag is set before Get, and Fill may then clear it. If the query returns no
-            ' rows, Fill is never called, so the flag stays true while every member keeps its
-            ' default.
+            ' rows, Get clears it and every member keeps its default.
             outfile.WriteLine(vbTab & vbTab & "m_IsUpdate = true;")
             If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & "// Call SetConnectionString() to set our connection string")
             If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & "// for connecting to the database")
@@ -341,7 +341,7 @@ Partial Public Class MSAccessPlugin
                     outfile.WriteLine(vbTab & vbTab & vbTab & "}")
                     outfile.WriteLine(vbTab & vbTab & vbTab & "return this.my" & CStr(drRow("FKCOLUMN_NAME")) & ";")
                     outfile.WriteLine(vbTab & vbTab & "}")
-                    outfile.WriteLine(vbTab & vbTab & "set { this.my" & CStr(drRow("FKCOLUMN_NAME")) & " = value; }")
+                    outfile.WriteLine(vbTab & vbTab & "set { this.my" & CStr(drRow("FKCOLUMN_NAME")) & " = value; if (value != null) this.m_" & CStr(drRow("FKCOLUMN_NAME")) & " = value." & SafeCSName(CStr(drRow("PKCOLUMN_NAME"))) & "; this.m_IsDirty = true; }")
                     outfile.WriteLine(vbTab & "}")
                     outfile.WriteLine("")
                 Next
@@ -524,6 +524,7 @@ Partial Public Class MSAccessPlugin
         outfile.WriteLine(vbTab & vbTab & vbTab & "ds = new DataSet();")
         outfile.WriteLine(vbTab & vbTab & vbTab & "da.Fill(ds);")
         outfile.WriteLine("")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "m_IsUpdate = false;")
         outfile.WriteLine(vbTab & vbTab & vbTab & "if (ds.Tables.Count > 0) {")
         outfile.WriteLine(vbTab & vbTab & vbTab & vbTab & "if (ds.Tables[0].Rows.Count > 0) {")
         ' Only the first row is used; any further rows returned by the query are ignored.
@@ -536,6 +537,7 @@ Partial Public Class MSAccessPlugin
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & vbTab & "// modified, then only one of two things usually can throw an error here.")
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & vbTab & "// Possibility number one: The SQL Server is down or cannot be accessed for some reason")
         If Not m_SuppressComments Then outfile.WriteLine(vbTab & vbTab & vbTab & "// or possibility number two: The stored procedure can not be found")
+        outfile.WriteLine(vbTab & vbTab & vbTab & "conn.Close();")
         outfile.WriteLine(vbTab & vbTab & vbTab & "throw ex;")
         outfile.WriteLine(vbTab & vbTab & "}")
         outfile.WriteLine(vbTab & vbTab & "conn.Close();")

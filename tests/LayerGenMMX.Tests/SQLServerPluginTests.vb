@@ -108,6 +108,7 @@ Public Class SQLServerPluginTests
         Assert.Contains("public void GetByCustomerID(int CustomerID)", Read("OrdersBusiness.CS"))
         Assert.Contains("public partial class Orders", Read("OrdersDataCustom.CS"))
         Assert.DoesNotMatch("catch \(Exception ex\) \{\s*throw ex;", data)
+        Assert.Contains("this.m_CustomerID = value.CustomerID; this.m_IsDirty = true;", data)
         Dim procedures As String = Read("Procedures.SQL")
         For Each name As String In {"spCustomersSelect", "spCustomersInsert", "spOrdersUpdate", "spOrdersDelete", "spOrdersGetAll", "spOrdersGetByCustomerID"}
             Assert.Contains("CREATE PROCEDURE " & name, procedures)
