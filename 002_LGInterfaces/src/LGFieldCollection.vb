@@ -13,6 +13,6 @@ Public Class LGFieldCollection
     End Property
 
     Public Function Add(ByVal Field As LGField) As Integer
-        InnerList.Add(Field)
+        Return InnerList.Add(Field)
     End Function
 End Class

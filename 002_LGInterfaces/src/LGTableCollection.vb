@@ -13,7 +13,7 @@ Public Class LGTableCollection
     End Property
 
     Public Function Add(ByVal Table As LGTable) As Integer
-        InnerList.Add(Table)
+        Return InnerList.Add(Table)
     End Function
 
 End Class

@@ -2,7 +2,7 @@
 ''' Later framework releases have larger values, running from dotNet20 = 2 up to dotNet40 = 6.
 ''' </summary>
 Public Enum DotNetVersions
-    Unknown = 1
+    Unknown = 0
     dotNet11 = 1
     dotNet20 = 2
     dotNet30 = 3
