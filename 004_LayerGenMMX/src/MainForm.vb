@@ -223,6 +223,7 @@ Public Class MainForm
         lgb = New LinearGradientBrush(New Point(0, 0), New Point(Me.Width, 0), Color.White, Color.Wheat)
 
         g.FillRectangle(lgb, Me.ClientRectangle)
+        lgb.Dispose()
     End Sub
 
 #End Region
@@ -256,7 +257,12 @@ Public Class MainForm
                 For Each f As FileInfo In fi
                     Dim bImplementsSQL, bImplementsVB, bImplementsCS As Boolean
                     'See if it implements ILGSQLPlugin 
-                    a = Assembly.LoadFrom(f.FullName)
+                    ' A DLL that is not a .NET assembly, such as a native library, is skipped.
+                    Try
+                        a = Assembly.LoadFrom(f.FullName)
+                    Catch ex As BadImageFormatException
+                        Continue For
+                    End Try
                     ' The plugin class is looked up in a fixed order, and the first match wins:
                     ' AssemblyName.AssemblyName, then AssemblyName, then
                     ' AssemblyName.SQLServerPlugin.
@@ -328,6 +334,7 @@ Public Class MainForm
 
         Dim strFileName2 As String
         Dim bFirstTimeSQL As Boolean = True
+        Dim bFirstTimeShared As Boolean = True
 
         ' SelectedItem is Nothing until a database type has been picked. The combo box holds only
         ' plugin FriendlyNames, so the lookup below finds a match once one is selected.
@@ -682,6 +689,9 @@ Public Class MainForm
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     '''''''''''''''''''''''''''''''''INTERFACES'''''''''''''''''''''''''''''''''
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+                    ' Interfaces and Universal are the same for every table, so they are written for the
+                    ' first table of the run only.
+                    If bFirstTimeShared Then
                     strFilename = "Interfaces." & strExtension
                     fqfn = strPath & strFilename
                     If File.Exists(fqfn) Then
@@ -705,6 +715,7 @@ Public Class MainForm
                     objSQLPluginObject.VBPlugin.BusinessWriteInterfaceFile(sw)
                     sw.Flush()
                     sw.Close()
+                    End If
 
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     '''''''''''''''''''''''''''''''''SQL PROCEDURES''''''''''''''''''''''''''''
@@ -753,6 +764,7 @@ Public Class MainForm
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     '''''''''''''''''''''''''''''''''UNIVERSAL THROTTLES'''''''''''''''''''''''
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+                    If bFirstTimeShared Then
                     strFilename = "Universal." & strExtension
                     fqfn = strPath & strFilename
                     If File.Exists(fqfn) Then
@@ -776,6 +788,8 @@ Public Class MainForm
                     objSQLPluginObject.VBPlugin.DataCreateUniversalFile(sw, CStr(dr("TABLE_NAME")))
                     sw.Flush()
                     sw.Close()
+                    bFirstTimeShared = False
+                    End If
 
                     'Add encryption code if necessary
                     If Me.chkEncryptTextFields.Checked = True Or Me.chkEncryptConnString.Checked = True Then
@@ -957,6 +971,9 @@ Public Class MainForm
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     '''''''''''''''''''''''''''''''''INTERFACES'''''''''''''''''''''''''''''''''
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+                    ' Interfaces and Universal are the same for every table, so they are written for the
+                    ' first table of the run only.
+                    If bFirstTimeShared Then
                     strFilename = "Interfaces." & strExtension
                     fqfn = strPath & strFilename
                     If File.Exists(fqfn) Then
@@ -980,6 +997,7 @@ Public Class MainForm
                     objSQLPluginObject.CSPlugin.BusinessWriteInterfaceFile(sw)
                     sw.Flush()
                     sw.Close()
+                    End If
 
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     '''''''''''''''''''''''''''''''''SQL PROCEDURES''''''''''''''''''''''''''''
@@ -1023,6 +1041,7 @@ Public Class MainForm
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     '''''''''''''''''''''''''''''''''UNIVERSAL THROTTLES'''''''''''''''''''''''
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+                    If bFirstTimeShared Then
                     strFilename = "Universal." & strExtension
                     fqfn = strPath & strFilename
                     If File.Exists(fqfn) Then
@@ -1046,6 +1065,8 @@ Public Class MainForm
                     objSQLPluginObject.CSPlugin.DataCreateUniversalFile(sw, CStr(dr("TABLE_NAME")))
                     sw.Flush()
                     sw.Close()
+                    bFirstTimeShared = False
+                    End If
 
                     'Add encryption code if necessary
                     If Me.chkEncryptTextFields.Checked = True Or Me.chkEncryptConnString.Checked = True Then
@@ -1058,7 +1079,8 @@ Public Class MainForm
             Next
 
             'Add auto insert
-            If Me.chkAutoInsert.Checked = True Then
+            ' Only a run that wrote Procedures.SQL has procedures to insert.
+            If Me.chkAutoInsert.Checked = True And strFileName2 <> "" Then
                 Dim s6 As String
 
                 If Me.txtOutputDirectory.Text.EndsWith("\") Then
@@ -1083,8 +1105,9 @@ Public Class MainForm
 
 #Region "   Buttons and Boxes   "
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
-        Me.fbdOutputSelect.ShowDialog()
-        Me.txtOutputDirectory.Text = Me.fbdOutputSelect.SelectedPath
+        If Me.fbdOutputSelect.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            Me.txtOutputDirectory.Text = Me.fbdOutputSelect.SelectedPath
+        End If
     End Sub
 
     Private Sub chkFalseErase_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkFalseErase.CheckedChanged

@@ -31,6 +31,7 @@ Public Class RegistryFunctions
             If Not ParentKey Is Nothing Then
                 ' A missing value gives Nothing, which compares equal to "" below.
                 RetVal = CStr(ParentKey.GetValue(ValueName))
+                ParentKey.Close()
             End If
         Catch ex As Exception
             ErrInfo = ex.Message
@@ -74,6 +75,7 @@ Public Class RegistryFunctions
             End If
 
             SubKey.SetValue(ValueName, Value)
+            SubKey.Close()
 
             Return True
 

@@ -16,7 +16,14 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub StartShowsThreePanelsAndOnePluginEntryPerPluginFound()
-        Dim f As LayerGenMMX.MainForm = StartMainForm()
+        Dim native As String = Path.Combine("Plugins", "native.dll")
+        File.WriteAllText(native, "not an assembly")
+        Dim f As LayerGenMMX.MainForm
+        Try
+            f = StartMainForm()
+        Finally
+            File.Delete(native)
+        End Try
         Try
             Assert.True(f.pnlLanguageOptions.Visible AndAlso f.pnlDatabaseOptions.Visible AndAlso f.pnlLayergenOptions.Visible)
             Assert.Equal({"SQL Server Plugin", "Microsoft Access Plugin"}, f.cmbDatabaseType.Items.Cast(Of String)())
@@ -83,6 +90,9 @@ Public Class MainFormTests
             f.fbdOutputSelect.SelectedPath = chosen
             RunModal(Sub() f.btnBrowse.PerformClick(), Sub(box) ButtonOf(box, "OK").PerformClick())
             Assert.Equal(chosen, f.txtOutputDirectory.Text)
+            f.txtOutputDirectory.Text = "kept"
+            RunModal(Sub() f.btnBrowse.PerformClick(), Sub(box) ButtonOf(box, "Cancel").PerformClick())
+            Assert.Equal("kept", f.txtOutputDirectory.Text)
         Finally
             f.Close()
         End Try

@@ -94,6 +94,7 @@ Public Class SQLServerPluginTests
     <Fact>
     Public Sub CSharpRunWritesBothLayersAndProceduresForKeyedTablesAndSkipsTheRest()
         Dim f As LayerGenMMX.MainForm = StartWithPlugin("C#")
+        f.rbAppend.Checked = True
         Dim listed As New List(Of String)
         Dim messages As List(Of String) = CreateLayers(f, {"Customers", "Orders", "Notes"}, listed:=listed)
         f.Close()
@@ -107,6 +108,7 @@ Public Class SQLServerPluginTests
         Assert.Contains("public static DataTable GetByCustomerID(", data)
         Assert.Contains("public void GetByCustomerID(int CustomerID)", Read("OrdersBusiness.CS"))
         Assert.Contains("public partial class Orders", Read("OrdersDataCustom.CS"))
+        Assert.Equal({1, 1}, {"Interfaces.CS", "Universal.CS"}.Select(Function(n) Text.RegularExpressions.Regex.Matches(Read(n), "namespace").Count))
         Assert.DoesNotMatch("catch \(Exception ex\) \{\s*throw ex;", data)
         Assert.Contains("this.m_CustomerID = value.CustomerID; this.m_IsDirty = true;", data)
         Dim procedures As String = Read("Procedures.SQL")
@@ -191,6 +193,7 @@ Public Class SQLServerPluginTests
     Public Sub AutoInsertDropsAndCreatesEachProcedureOnTheServer()
         Dim f As LayerGenMMX.MainForm = StartWithPlugin("C#")
         f.chkAutoInsert.Checked = True
+        Assert.Equal({"Table Notes has no primary key. Skipping", "Layers created!"}, CreateLayers(f, {"Notes"}))
         CreateLayers(f, {"Orders"})
         CreateLayers(f, {"Orders"})
         f.Close()
