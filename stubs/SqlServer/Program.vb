@@ -1,5 +1,5 @@
 ' SQL Server stand-in. SQL Server cannot run on this machine, so this small console program takes
-' its place for 001_SQLServerPlugin: it listens on 127.0.0.1, speaks enough TDS 7.4 for the plugin's
+' its place for SQLServerPlugin: it listens on 127.0.0.1, speaks enough TDS 7.4 for the plugin's
 ' calls (sp_tables, sp_columns, sp_pkeys, sp_fkeys, sp_columns_rowset, fn_listextendedproperty
 ' through sp_executesql, and the DROP / CREATE PROCEDURE batches), and answers them from the T-SQL
 ' schema script named on its command line. It is not a database: it holds no rows, runs no queries,
