@@ -501,16 +501,16 @@ Partial Public Class SQLServerPlugin
         GetAll = 5
     End Enum
 
-    Private Function GetStoredProcedureName(ByVal TableName As String, ByVal ProcedueType As ProcedureTypes) As String
+    Private Function GetStoredProcedureName(ByVal TableName As String, ByVal ProcedureType As ProcedureTypes) As String
         ' ProperCase gives "ORDERS" the name "spOrdersSelect" for Select. Any procedure type other
         ' than the four tested here produces the Update name.
-        If ProcedueType = ProcedureTypes.Delete Then
+        If ProcedureType = ProcedureTypes.Delete Then
             Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Delete"
-        ElseIf ProcedueType = ProcedureTypes.Insert Then
+        ElseIf ProcedureType = ProcedureTypes.Insert Then
             Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Insert"
-        ElseIf ProcedueType = ProcedureTypes.Select Then
+        ElseIf ProcedureType = ProcedureTypes.Select Then
             Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Select"
-        ElseIf ProcedueType = ProcedureTypes.GetAll Then
+        ElseIf ProcedureType = ProcedureTypes.GetAll Then
             Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "GetAll"
         Else
             Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Update"

@@ -97,7 +97,7 @@ Partial Public Class SQLServerPlugin
     ''' instance GetConnectString. DataWriteConnectStringRoutines must write that method into the
     ''' same class.
     ''' </summary>
-    Public Sub DataWriteGetBySQLStatement(ByVal OutFile As StreamWriter, ByVal TableNamea As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetBySQLStatement
+    Public Sub DataWriteGetBySQLStatement(ByVal OutFile As StreamWriter, ByVal TableName As String) Implements LGInterfaces.ILGCSPlugin.DataWriteGetBySQLStatement
         OutFile.WriteLine("#region ""GetBySQLStatement SubRoutine""")
         OutFile.WriteLine(vbTab & "public static DataTable GetBySQLStatement(string SQLText)")
         OutFile.WriteLine(vbTab & "{")
