@@ -524,7 +524,7 @@ Partial Public Class SQLServerPlugin
         End Get
     End Property
 
-    'Unsupported Properties from VB
+    'The same options, set through ILGVBPlugin
     Private WriteOnly Property ILGVBPlugin_SuppressComments() As Boolean Implements LGInterfaces.ILGVBPlugin.SuppressComments
         Set(ByVal Value As Boolean)
             m_SuppressComments = Value
