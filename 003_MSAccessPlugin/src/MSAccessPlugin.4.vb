@@ -268,9 +268,9 @@ Partial Public Class MSAccessPlugin
     Public Sub LGDestroy() Implements ILGSQLPlugin.LGDestroy
         WriteToRegistry(RegistryHive.CurrentUser, "Software\Sample Vendor\LayerGen MMX\MSAccess Plugin\", "FileName", CType(FetchControl("MSAccessPluginTextBox1"), TextBox).Text)
 
-        ' SqlConnection is only set once Create Layers has been pressed.
-        If SqlConnection Is Nothing Then Exit Sub
-        SqlConnection.Close()
+        ' m_Connection is only set once Create Layers has been pressed.
+        If m_Connection Is Nothing Then Exit Sub
+        m_Connection.Close()
     End Sub
 
     ''' <summary>
@@ -302,10 +302,10 @@ Partial Public Class MSAccessPlugin
 
         ' Tables and views are read separately and merged, so the result holds both with
         ' TABLE_TYPE telling them apart.
-        schemaTable = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+        schemaTable = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
                New Object() {Nothing, Nothing, Nothing, "Table"})
 
-        schemaTable.Merge(SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+        schemaTable.Merge(m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
                New Object() {Nothing, Nothing, Nothing, "View"}))
 
         ' Removing a row shifts the later rows down, so the scan stops at the first match and
@@ -357,14 +357,13 @@ Partial Public Class MSAccessPlugin
 
     Private Function GetTablesDataTable() As DataTable
 
-        Dim t As New LGTableCollection
         Dim schemaTable As New DataTable
         Dim Done As Boolean = False
 
-        schemaTable = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+        schemaTable = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
                New Object() {Nothing, Nothing, Nothing, "Table"})
 
-        schemaTable.Merge(SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+        schemaTable.Merge(m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
                New Object() {Nothing, Nothing, Nothing, "View"}))
 
         ' Same sp_ filtering as GetTables, so both methods see the same set of tables and
@@ -437,118 +436,117 @@ Partial Public Class MSAccessPlugin
 
         ' Every press closes the previous connection, then creates and opens a new one from the
         ' current file name.
-        If Not SqlConnection Is Nothing Then SqlConnection.Close()
-        SqlConnection = New OleDbConnection(GetConnectionString)
-        SqlConnection.Open()
+        If Not m_Connection Is Nothing Then m_Connection.Close()
+        m_Connection = New OleDbConnection(GetConnectionString)
+        m_Connection.Open()
     End Sub
 
-    Protected Sub CreateStoredProcedureGetAll(ByVal outfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+    Protected Sub CreateStoredProcedureGetAll(ByVal outfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal TableName As String, ByVal PrimaryKey As String)
         Dim FieldCount As Integer = Fields.Count
         Dim fc As Integer
-        Dim v As String = ""
+        Dim QueryText As String = ""
         outfile.WriteLine("")
-        ' The output file gets a readable copy, while v holds the text passed to
+        ' The output file gets a readable copy, while QueryText holds the text passed to
         ' CreateProcedure. Both must be built in step.
         outfile.Write("SELECT ")
-        v = v & "SELECT "
-        Dim fn As String
+        QueryText = QueryText & "SELECT "
+        Dim FieldName As String
         For fc = 1 To FieldCount Step 1
-            fn = Fields.LGField(fc - 1).FieldName
+            FieldName = Fields.LGField(fc - 1).FieldName
             ' The last field gets no trailing comma.
             If fc = FieldCount Then
-                outfile.Write(tn & "." & fn)
-                v = v & tn & "." & fn
+                outfile.Write(TableName & "." & FieldName)
+                QueryText = QueryText & TableName & "." & FieldName
             Else
-                outfile.Write(tn & "." & fn & ", ")
-                v = v & tn & "." & fn & ", "
+                outfile.Write(TableName & "." & FieldName & ", ")
+                QueryText = QueryText & TableName & "." & FieldName & ", "
             End If
         Next
-        ' v uses vbCrLf while the file uses the writer's NewLine, so line breaks in the two
+        ' QueryText uses vbCrLf while the file uses the writer's NewLine, so line breaks in the two
         ' copies can differ.
-        v = v & vbCrLf & "FROM " & tn
+        QueryText = QueryText & vbCrLf & "FROM " & TableName
         outfile.Write(outfile.NewLine)
-        outfile.WriteLine("FROM " & tn)
+        outfile.WriteLine("FROM " & TableName)
         outfile.WriteLine("")
 
-        CreateProcedure("sp" & tn & "GetAll", v)
+        CreateProcedure("sp" & TableName & "GetAll", QueryText)
     End Sub
 
 #Region " Insert "
 
-    Protected Sub CreateStoredProcedureDelete(ByVal outfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+    Protected Sub CreateStoredProcedureDelete(ByVal outfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal TableName As String, ByVal PrimaryKey As String)
         Dim FieldCount As Integer = Fields.Count
         Dim fc As Integer
 
-        Dim v As String = ""
+        Dim QueryText As String = ""
         ' The field list after DELETE follows Access's own SQL form, and the key is passed as
         ' a parameter.
-        v = "DELETE "
+        QueryText = "DELETE "
 
         outfile.WriteLine("")
         outfile.Write("DELETE ")
 
-        Dim fn As String
+        Dim FieldName As String
         For fc = 1 To FieldCount Step 1
-            fn = Fields.LGField(fc - 1).FieldName
+            FieldName = Fields.LGField(fc - 1).FieldName
             If fc = FieldCount Then
-                outfile.Write(tn & "." & fn)
-                v = v & tn & "." & fn
+                outfile.Write(TableName & "." & FieldName)
+                QueryText = QueryText & TableName & "." & FieldName
             Else
-                outfile.Write(tn & "." & fn & ", ")
-                v = v & tn & "." & fn & ", "
+                outfile.Write(TableName & "." & FieldName & ", ")
+                QueryText = QueryText & TableName & "." & FieldName & ", "
             End If
         Next
         outfile.Write(outfile.NewLine)
-        outfile.WriteLine("FROM " & tn)
+        outfile.WriteLine("FROM " & TableName)
         ' The bracketed, quoted key name matches no column, so Access treats it as the
         ' parameter of the saved query.
-        v = v & vbCrLf & "FROM " & tn & vbCrLf & "WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
-        outfile.WriteLine("WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
+        QueryText = QueryText & vbCrLf & "FROM " & TableName & vbCrLf & "WHERE (((" & TableName & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
+        outfile.WriteLine("WHERE (((" & TableName & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
         outfile.WriteLine("")
-        CreateProcedure("sp" & tn & "Delete", v)
+        CreateProcedure("sp" & TableName & "Delete", QueryText)
 
 
     End Sub
 
-    Protected Sub CreateStoredProcedureInsert(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
-        Dim valuecount As Integer = 0
+    Protected Sub CreateStoredProcedureInsert(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal TableName As String, ByVal PrimaryKey As String)
         Dim FieldCount As Integer = Fields.Count
         ' The lists end at the last field that is not an identity field.
-        Do While FieldCount > 1 AndAlso IsIdentityField(tn, Fields.LGField(FieldCount - 1).FieldName)
+        Do While FieldCount > 1 AndAlso IsIdentityField(TableName, Fields.LGField(FieldCount - 1).FieldName)
             FieldCount -= 1
         Loop
 
         Dim fc As Integer
-        Dim v As String = "INSERT INTO " & tn & " ("
+        Dim QueryText As String = "INSERT INTO " & TableName & " ("
 
-        Outputfile.Write("INSERT INTO " & tn & " (")
-        Dim fn As String
+        Outputfile.Write("INSERT INTO " & TableName & " (")
+        Dim FieldName As String
         For fc = 1 To FieldCount Step 1
-            fn = Fields.LGField(fc - 1).FieldName
+            FieldName = Fields.LGField(fc - 1).FieldName
             ' Identity fields are skipped because the database assigns their values.
-            If IsIdentityField(tn, fn) Then Continue For
+            If IsIdentityField(TableName, FieldName) Then Continue For
             If fc = FieldCount Then
-                v = v & fn & " )" & vbCrLf
-                Outputfile.WriteLine(fn & " )")
+                QueryText = QueryText & FieldName & " )" & vbCrLf
+                Outputfile.WriteLine(FieldName & " )")
             Else
-                Outputfile.Write(fn & ", ")
-                v = v & fn & ", "
+                Outputfile.Write(FieldName & ", ")
+                QueryText = QueryText & FieldName & ", "
             End If
         Next
 
         Outputfile.Write("SELECT ")
-        v = v & "SELECT "
+        QueryText = QueryText & "SELECT "
         For fc = 1 To FieldCount Step 1
-            fn = Fields.LGField(fc - 1).FieldName
-            If IsIdentityField(tn, fn) Then Continue For
+            FieldName = Fields.LGField(fc - 1).FieldName
+            If IsIdentityField(TableName, FieldName) Then Continue For
             If fc = FieldCount Then
                 ' Each value comes from a bracketed parameter named after its field, so
                 ' callers supply one parameter per non-identity column.
-                v = v & "['" & fn & "'] AS " & fn & ";"
-                Outputfile.WriteLine("['" & fn & "'] AS " & fn & ";")
+                QueryText = QueryText & "['" & FieldName & "'] AS " & FieldName & ";"
+                Outputfile.WriteLine("['" & FieldName & "'] AS " & FieldName & ";")
             Else
-                Outputfile.Write("['" & fn & "'] AS " & fn & ", ")
-                v = v & "['" & fn & "'] AS " & fn & ", "
+                Outputfile.Write("['" & FieldName & "'] AS " & FieldName & ", ")
+                QueryText = QueryText & "['" & FieldName & "'] AS " & FieldName & ", "
             End If
         Next
 
@@ -557,7 +555,7 @@ Partial Public Class MSAccessPlugin
         Outputfile.WriteLine("")
         Outputfile.WriteLine("")
 
-        CreateProcedure("sp" & tn & "Insert", v)
+        CreateProcedure("sp" & TableName & "Insert", QueryText)
 
 
     End Sub
@@ -566,40 +564,39 @@ Partial Public Class MSAccessPlugin
 
 #Region " Update "
 
-    Protected Sub CreateStoredProcedureUpdate(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
-        Dim valuecount As Integer = 0
+    Protected Sub CreateStoredProcedureUpdate(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal TableName As String, ByVal PrimaryKey As String)
         Dim FieldCount As Integer = Fields.Count
         ' The SET list ends at the last field that is not an identity field.
-        Do While FieldCount > 1 AndAlso IsIdentityField(tn, Fields.LGField(FieldCount - 1).FieldName)
+        Do While FieldCount > 1 AndAlso IsIdentityField(TableName, Fields.LGField(FieldCount - 1).FieldName)
             FieldCount -= 1
         Loop
 
         Dim fc As Integer
-        Dim v As String = "UPDATE " & tn & " SET "
-        OutputFile.Write("UPDATE " & tn & " SET ")
-        Dim fn As String
+        Dim QueryText As String = "UPDATE " & TableName & " SET "
+        OutputFile.Write("UPDATE " & TableName & " SET ")
+        Dim FieldName As String
         For fc = 1 To FieldCount Step 1
-            fn = Fields.LGField(fc - 1).FieldName
+            FieldName = Fields.LGField(fc - 1).FieldName
 
             ' Identity fields are never set, so the primary key is only written here if it is
             ' not an identity field.
-            If IsIdentityField(tn, fn) Then Continue For
+            If IsIdentityField(TableName, FieldName) Then Continue For
 
             If fc = FieldCount Then
-                OutputFile.Write(tn & "." & fn & " = ['" & fn & "']")
+                OutputFile.Write(TableName & "." & FieldName & " = ['" & FieldName & "']")
                 OutputFile.Write(OutputFile.NewLine)
-                v = v & tn & "." & fn & " = ['" & fn & "']" & vbCrLf
+                QueryText = QueryText & TableName & "." & FieldName & " = ['" & FieldName & "']" & vbCrLf
             Else
-                OutputFile.Write(tn & "." & fn & " = ['" & fn & "'], ")
-                v = v & tn & "." & fn & " = ['" & fn & "'], "
+                OutputFile.Write(TableName & "." & FieldName & " = ['" & FieldName & "'], ")
+                QueryText = QueryText & TableName & "." & FieldName & " = ['" & FieldName & "'], "
             End If
         Next
-        OutputFile.WriteLine("WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
-        v = v & "WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
+        OutputFile.WriteLine("WHERE (((" & TableName & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
+        QueryText = QueryText & "WHERE (((" & TableName & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
         OutputFile.WriteLine("")
         OutputFile.WriteLine("")
 
-        CreateProcedure("sp" & tn & "Update", v)
+        CreateProcedure("sp" & TableName & "Update", QueryText)
 
 
     End Sub
@@ -608,35 +605,35 @@ Partial Public Class MSAccessPlugin
 
 #Region " Select "
 
-    Protected Sub CreateStoredProcedureSelect(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+    Protected Sub CreateStoredProcedureSelect(ByVal OutputFile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal TableName As String, ByVal PrimaryKey As String)
         Dim FieldCount As Integer = Fields.Count
         Dim fc As Integer
-        Dim v As String = ""
-        v = v & "SELECT "
+        Dim QueryText As String = ""
+        QueryText = QueryText & "SELECT "
         OutputFile.WriteLine("")
         OutputFile.Write("SELECT ")
 
-        Dim fn As String
+        Dim FieldName As String
 
         For fc = 1 To FieldCount Step 1
-            fn = Fields.LGField(fc - 1).FieldName
+            FieldName = Fields.LGField(fc - 1).FieldName
             If fc = FieldCount Then
-                OutputFile.Write(tn & "." & fn)
-                v = v + tn & "." & fn
+                OutputFile.Write(TableName & "." & FieldName)
+                QueryText = QueryText + TableName & "." & FieldName
             Else
-                OutputFile.Write(tn & "." & fn & ", ")
-                v = v + tn & "." & fn & ", "
+                OutputFile.Write(TableName & "." & FieldName & ", ")
+                QueryText = QueryText + TableName & "." & FieldName & ", "
             End If
         Next
         ' The key filter uses the same bracketed parameter form as Delete and Update.
         OutputFile.Write(OutputFile.NewLine)
-        v = v & vbCrLf & "FROM " & tn & " "
-        OutputFile.WriteLine("FROM " & tn)
-        OutputFile.WriteLine("WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
-        v = v & "WHERE (((" & tn & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
+        QueryText = QueryText & vbCrLf & "FROM " & TableName & " "
+        OutputFile.WriteLine("FROM " & TableName)
+        OutputFile.WriteLine("WHERE (((" & TableName & "." & PrimaryKey & ")=['" & PrimaryKey & "']));")
+        QueryText = QueryText & "WHERE (((" & TableName & "." & PrimaryKey & ")=['" & PrimaryKey & "']));"
         OutputFile.WriteLine("")
 
-        CreateProcedure("sp" & tn & "Select", v)
+        CreateProcedure("sp" & TableName & "Select", QueryText)
 
     End Sub
 
@@ -644,14 +641,13 @@ Partial Public Class MSAccessPlugin
 
 #Region " Select By Foreign Key "
 
-    Protected Sub CreateStoredProcedureFKs(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal tn As String, ByVal PrimaryKey As String)
+    Protected Sub CreateStoredProcedureFKs(ByVal Outputfile As System.IO.StreamWriter, ByVal Fields As LGFieldCollection, ByVal TableName As String, ByVal PrimaryKey As String)
         Dim fkeycount As Integer = 0
-        Dim valuecount As Integer = 0
         Dim FieldCount As Integer = Fields.Count
         Dim Tables As New DataTable
         Dim fc As Integer
-        Dim v As String = ""
-        Tables = GetForeignKeys(tn)
+        Dim QueryText As String = ""
+        Tables = GetForeignKeys(TableName)
 
         ' When the table has no foreign keys, nothing is written to the output file at all.
         If Tables.Rows.Count = 0 Then
@@ -665,27 +661,27 @@ Partial Public Class MSAccessPlugin
         While fkeycount < Tables.Rows.Count
 
             Outputfile.Write("SELECT ")
-            v = "SELECT "
+            QueryText = "SELECT "
 
-            Dim fn As String
+            Dim FieldName As String
 
             For fc = 1 To FieldCount Step 1
-                fn = Fields.LGField(fc - 1).FieldName
+                FieldName = Fields.LGField(fc - 1).FieldName
                 If fc = FieldCount Then
-                    Outputfile.Write(tn & "." & fn)
-                    v = v & tn & "." & fn
+                    Outputfile.Write(TableName & "." & FieldName)
+                    QueryText = QueryText & TableName & "." & FieldName
                 Else
-                    Outputfile.Write(tn & "." & fn & ", ")
-                    v = v & tn & "." & fn & ", "
+                    Outputfile.Write(TableName & "." & FieldName & ", ")
+                    QueryText = QueryText & TableName & "." & FieldName & ", "
                 End If
             Next
-            v = v & vbCrLf
+            QueryText = QueryText & vbCrLf
             Outputfile.Write(Outputfile.NewLine)
-            Outputfile.WriteLine("FROM " & tn)
-            v = v & "FROM " & tn & " WHERE (((" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & "']));"
-            v = v & vbCrLf
+            Outputfile.WriteLine("FROM " & TableName)
+            QueryText = QueryText & "FROM " & TableName & " WHERE (((" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & "']));"
+            QueryText = QueryText & vbCrLf
 
-            CreateProcedure("sp" & tn & "GetBy" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME"), v)
+            CreateProcedure("sp" & TableName & "GetBy" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME"), QueryText)
 
             Outputfile.WriteLine("WHERE (((" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & ")=['" & Tables.Rows(fkeycount).Item("FKCOLUMN_NAME") & "']));")
             Outputfile.WriteLine("")
@@ -723,7 +719,7 @@ Partial Public Class MSAccessPlugin
         Dim schemaTable2 As New DataTable
         ' With all restrictions Nothing, every foreign key in the database is returned, and
         ' the rows are filtered here.
-        schemaTable = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Foreign_Keys, _
+        schemaTable = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Foreign_Keys, _
                New Object() {Nothing, Nothing, Nothing, Nothing})
 
         ' Column names are copied without underscores; CreateStoredProcedureFKs reads

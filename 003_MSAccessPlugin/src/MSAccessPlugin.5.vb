@@ -160,7 +160,7 @@ Partial Public Class MSAccessPlugin
 		Dim reader As OleDbDataReader
 
 		cmd.CommandText = "SELECT TOP 1 * FROM " & tablename
-		cmd.Connection = SqlConnection
+		cmd.Connection = m_Connection
 		' SchemaOnly returns column metadata without reading rows. KeyInfo adds key details to
 		' that metadata, including the IsAutoIncrement flag used below.
 		reader = cmd.ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly)
@@ -222,7 +222,7 @@ Partial Public Class MSAccessPlugin
 
 		' The restriction array is catalog, schema, table, column. Nothing means no filter, so
 		' every column of this table is returned.
-		dt = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, TableName, Nothing})
+		dt = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, TableName, Nothing})
 
 
 		For Each dr2 In dt.Rows
@@ -377,7 +377,7 @@ Partial Public Class MSAccessPlugin
 		Dim cmd As New OleDbCommand
 
 		cmd.CommandText = "DROP PROCEDURE " & ProcName
-		cmd.Connection = SqlConnection
+		cmd.Connection = m_Connection
 
 		Try
 			cmd.ExecuteNonQuery()
@@ -397,7 +397,7 @@ Partial Public Class MSAccessPlugin
 
 		' Any error in the create is swallowed and reported only as False.
 		cmd.CommandText = "CREATE PROC " & ProcName & " AS " & SQLText
-		cmd.Connection = SqlConnection
+		cmd.Connection = m_Connection
 
 		Try
 			cmd.ExecuteNonQuery()
@@ -453,7 +453,7 @@ Partial Public Class MSAccessPlugin
 		Dim dt As New DataTable
 		' The restriction array is catalog, schema, table. Any key row at all counts as having a
 		' primary key.
-		dt = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Primary_Keys, New Object() {Nothing, Nothing, TableName})
+		dt = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Primary_Keys, New Object() {Nothing, Nothing, TableName})
 
 		If dt.Rows.Count = 0 Then
 			Return False
@@ -465,7 +465,7 @@ Partial Public Class MSAccessPlugin
 
 	Protected Function GetPrimaryKey(ByVal TableName As String) As String
 		Dim dt As New DataTable
-		dt = SqlConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Primary_Keys, New Object() {Nothing, Nothing, TableName})
+		dt = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Primary_Keys, New Object() {Nothing, Nothing, TableName})
 
 		If dt.Rows.Count > 0 Then
 			' With a composite key, only the first key column is returned.
@@ -532,17 +532,17 @@ Partial Public Class MSAccessPlugin
 	''' ProperCase changes the first letter of each word to upper case and the rest to lower case,
 	''' and spaces remain. "ORDER items" with Select gives "spOrder ItemsSelect".
 	''' </summary>
-	Private Function GetStoredProcedureName(ByVal TableName As String, ByVal ProcedueType As ProcedureTypes) As String
-		If ProcedueType = ProcedureTypes.Delete Then
+	Private Function GetStoredProcedureName(ByVal TableName As String, ByVal ProcedureType As ProcedureTypes) As String
+		If ProcedureType = ProcedureTypes.Delete Then
 			Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Delete"
 		End If
-		If ProcedueType = ProcedureTypes.Insert Then
+		If ProcedureType = ProcedureTypes.Insert Then
 			Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Insert"
 		End If
-		If ProcedueType = ProcedureTypes.Select Then
+		If ProcedureType = ProcedureTypes.Select Then
 			Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "Select"
 		End If
-		If ProcedueType = ProcedureTypes.GetAll Then
+		If ProcedureType = ProcedureTypes.GetAll Then
 			Return "sp" & StrConv(TableName, VbStrConv.ProperCase) & "GetAll"
 		End If
 		' Any procedure type not matched above is named as Update.

@@ -369,9 +369,9 @@ Public Class Encryption64
     End Function
 
     Public Function Encrypt(ByVal stringToEncrypt As String, _
-    ByVal SEncryptionKey As String) As String
+    ByVal sEncryptionKey As String) As String
         Try
-            key = System.Text.Encoding.UTF8.GetBytes(Left(SEncryptionKey, 8))
+            key = System.Text.Encoding.UTF8.GetBytes(Left(sEncryptionKey, 8))
             Dim des As New DESCryptoServiceProvider
             Dim inputByteArray() As Byte = System.Text.Encoding.UTF8.GetBytes( _
                 stringToEncrypt)

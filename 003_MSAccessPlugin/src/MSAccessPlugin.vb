@@ -17,7 +17,7 @@ Partial Public Class MSAccessPlugin
     Private m_Encryption As Boolean
     Private m_FalseErase As Boolean
     Private m_FalseEraseField As String
-    Private SqlConnection As OleDbConnection
+    Private m_Connection As OleDbConnection
     Private m_EncryptedConnectionString As Boolean
 
 
