@@ -332,7 +332,7 @@ Public Class MainForm
         Dim diOutput As DirectoryInfo
         Dim sw As StreamWriter
 
-        Dim strFileName2 As String
+        Dim strProceduresFile As String
         Dim bFirstTimeSQL As Boolean = True
         Dim bFirstTimeShared As Boolean = True
 
@@ -427,7 +427,7 @@ Public Class MainForm
         sw = Nothing
 
         Dim ts As New TableSelector
-        ts.Table = objSQLPluginObject.SQLPlugin.GetTables()
+        ts.Tables = objSQLPluginObject.SQLPlugin.GetTables()
         ts.ShowDialog()
 
         ' Only an explicit Cancel aborts; any other return code continues with the selected
@@ -442,7 +442,7 @@ Public Class MainForm
         ' in the VB.NET branch.
         Me.ProgressWindow = New PleaseWait()
 
-        strFileName2 = ""
+        strProceduresFile = ""
 
         If CStr(Me.cmbLanguage.SelectedItem) = "VB.NET" Then
             objSQLPluginObject.VBPlugin.SuppressComments = Me.chkSupressComments.Checked
@@ -556,11 +556,10 @@ Public Class MainForm
                     Me.ProgressWindow.Invalidate()
 
                     ' On split, the footer closes the main data file first, and the custom query
-                    ' code then goes to a separate TableDataCustom file. The enum is compared by
-                    ' its integer value, so the split needs both the plugin flag and a
-                    ' DotNetTargetVersion whose numeric value is at least 2. Otherwise everything
-                    ' stays in one file.
-                    If objSQLPluginObject.VBPlugin.NewFileOnPartial = True And CInt(objSQLPluginObject.SQLPlugin.DotNetTargetVersion) >= 2 Then
+                    ' code then goes to a separate TableDataCustom file. The split needs both the
+                    ' plugin flag and a DotNetTargetVersion of .NET 2.0 or later. Otherwise
+                    ' everything stays in one file.
+                    If objSQLPluginObject.VBPlugin.NewFileOnPartial = True And objSQLPluginObject.SQLPlugin.DotNetTargetVersion >= LGInterfaces.DotNetVersions.DotNet20 Then
                         'Close old file
                         objSQLPluginObject.VBPlugin.DataWriteFooter(sw, CStr(dr("TABLE_NAME")))
                         sw.Flush()
@@ -646,7 +645,7 @@ Public Class MainForm
                     ' This is the same split as the data layer, using the same condition. The
                     ' collection footer closes the main business file, and the custom query code
                     ' goes to a TableBusinessCustom file.
-                    If objSQLPluginObject.VBPlugin.NewFileOnPartial = True And CInt(objSQLPluginObject.SQLPlugin.DotNetTargetVersion) >= 2 Then
+                    If objSQLPluginObject.VBPlugin.NewFileOnPartial = True And objSQLPluginObject.SQLPlugin.DotNetTargetVersion >= LGInterfaces.DotNetVersions.DotNet20 Then
                         'Close old file
                         objSQLPluginObject.VBPlugin.BusinessWriteCollectionFooter(sw, CStr(dr("TABLE_NAME")))
                         sw.Flush()
@@ -722,7 +721,7 @@ Public Class MainForm
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     strFilename = "Procedures.SQL"
                     fqfn = strPath & strFilename
-                    strFileName2 = fqfn
+                    strProceduresFile = fqfn
 
                     If File.Exists(fqfn) Then
                         Dim frmOverwrite As OverwriteBox = New OverwriteBox()
@@ -762,7 +761,7 @@ Public Class MainForm
                     sw.Close()
 
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-                    '''''''''''''''''''''''''''''''''UNIVERSAL THROTTLES'''''''''''''''''''''''
+                    '''''''''''''''''''''''''''''''''UNIVERSAL FILE''''''''''''''''''''''''''''
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     If bFirstTimeShared Then
                     strFilename = "Universal." & strExtension
@@ -863,9 +862,8 @@ Public Class MainForm
                     objSQLPluginObject.CSPlugin.DataWriteGetBySQLStatement(sw, CStr(dr("TABLE_NAME")))
                     objSQLPluginObject.CSPlugin.DataWriteGetBySubs(sw, CStr(dr("TABLE_NAME")))
 
-                    ' This is the same data-layer split rule as for VB.NET, using the numeric
-                    ' value of the enum.
-                    If objSQLPluginObject.CSPlugin.NewFileOnPartial = True And CInt(objSQLPluginObject.SQLPlugin.DotNetTargetVersion) >= 2 Then
+                    ' This is the same data-layer split rule as for VB.NET.
+                    If objSQLPluginObject.CSPlugin.NewFileOnPartial = True And objSQLPluginObject.SQLPlugin.DotNetTargetVersion >= LGInterfaces.DotNetVersions.DotNet20 Then
                         'Close old file
                         objSQLPluginObject.CSPlugin.DataWriteFooter(sw, CStr(dr("TABLE_NAME")))
                         sw.Flush()
@@ -931,7 +929,7 @@ Public Class MainForm
                     objSQLPluginObject.CSPlugin.BusinessWriteCollectionClass(sw, CStr(dr("TABLE_NAME")))
 
                     ' This is the same business-layer split rule as for VB.NET.
-                    If objSQLPluginObject.CSPlugin.NewFileOnPartial = True And CInt(objSQLPluginObject.SQLPlugin.DotNetTargetVersion) >= 2 Then
+                    If objSQLPluginObject.CSPlugin.NewFileOnPartial = True And objSQLPluginObject.SQLPlugin.DotNetTargetVersion >= LGInterfaces.DotNetVersions.DotNet20 Then
                         'Close old file
                         objSQLPluginObject.CSPlugin.BusinessWriteCollectionFooter(sw, CStr(dr("TABLE_NAME")))
                         sw.Flush()
@@ -1004,7 +1002,7 @@ Public Class MainForm
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     strFilename = "Procedures.SQL"
                     fqfn = strPath & strFilename
-                    strFileName2 = fqfn
+                    strProceduresFile = fqfn
 
                     ' Procedures.SQL follows the same first-table-only choice as in the VB.NET
                     ' branch.
@@ -1039,7 +1037,7 @@ Public Class MainForm
                     sw.Close()
 
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-                    '''''''''''''''''''''''''''''''''UNIVERSAL THROTTLES'''''''''''''''''''''''
+                    '''''''''''''''''''''''''''''''''UNIVERSAL FILE''''''''''''''''''''''''''''
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                     If bFirstTimeShared Then
                     strFilename = "Universal." & strExtension
@@ -1080,18 +1078,18 @@ Public Class MainForm
 
             'Add auto insert
             ' Only a run that wrote Procedures.SQL has procedures to insert.
-            If Me.chkAutoInsert.Checked = True And strFileName2 <> "" Then
-                Dim s6 As String
+            If Me.chkAutoInsert.Checked = True And strProceduresFile <> "" Then
+                Dim strProceduresPath As String
 
                 If Me.txtOutputDirectory.Text.EndsWith("\") Then
-                    s6 = Me.txtOutputDirectory.Text & "Procedures.SQL"
+                    strProceduresPath = Me.txtOutputDirectory.Text & "Procedures.SQL"
                 Else
-                    s6 = Me.txtOutputDirectory.Text & "\Procedures.SQL"
+                    strProceduresPath = Me.txtOutputDirectory.Text & "\Procedures.SQL"
                 End If
-                Dim sr As New StreamReader(s6)
-                Dim strSn As String = sr.ReadToEnd()
+                Dim sr As New StreamReader(strProceduresPath)
+                Dim strProcedures As String = sr.ReadToEnd()
                 sr.Close()
-                objSQLPluginObject.SQLPlugin.AutoInsertProcedures(strSn)
+                objSQLPluginObject.SQLPlugin.AutoInsertProcedures(strProcedures)
             End If
 
             objSQLPluginObject.SQLPlugin.LGDestroy()

@@ -41,7 +41,7 @@ Public Class TableSelector
         End Get
     End Property
 
-    Public Property Table() As LGTableCollection
+    Public Property Tables() As LGTableCollection
         Get
             Return m_Tables
         End Get
@@ -68,7 +68,7 @@ Public Class TableSelector
 
         Dim t As LGTable
 
-        ' Table must be set before the form loads, or this loop fails. Every table starts ticked.
+        ' Tables must be set before the form loads, or this loop fails. Every table starts ticked.
         For Each t In m_Tables
 
             cblTables.Items.Add(t.TableName, True)
@@ -135,7 +135,7 @@ Public Class TableSelector
         m_SelectedTables = New DataTable
         m_SelectedTables.Columns.Add("TABLE_NAME")
 
-        ' Rows follow the list's sorted order, not the order of Table.
+        ' Rows follow the list's sorted order, not the order of Tables.
         For i = 1 To cblTables.Items.Count
 
             If cblTables.GetItemCheckState(i - 1) = CheckState.Checked Then

@@ -121,7 +121,7 @@ Public Class MainFormTests
         Next
         Dim f As LayerGenMMX.MainForm = StartMainForm()
         Try
-            Dim ts As New LayerGenMMX.TableSelector() With {.Table = tables}
+            Dim ts As New LayerGenMMX.TableSelector() With {.Tables = tables}
             RunModal(Sub() ts.ShowDialog(), Sub(box)
                                                  ts.btnUnSelectAll.PerformClick()
                                                  ts.cblTables.SetItemChecked(ts.cblTables.Items.IndexOf("Orders"), True)
@@ -131,7 +131,7 @@ Public Class MainFormTests
             Assert.Equal({"Orders"}, ts.SelectedTables.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("TABLE_NAME"))))
             Assert.True(f.Enabled)
 
-            ts = New LayerGenMMX.TableSelector() With {.Table = tables}
+            ts = New LayerGenMMX.TableSelector() With {.Tables = tables}
             RunModal(Sub() ts.ShowDialog(), Sub(box)
                                                  ts.btnUnSelectAll.PerformClick()
                                                  ts.btnSelectAll.PerformClick()
@@ -139,7 +139,7 @@ Public Class MainFormTests
                                              End Sub)
             Assert.Equal(3, ts.SelectedTables.Rows.Count)
 
-            ts = New LayerGenMMX.TableSelector() With {.Table = tables}
+            ts = New LayerGenMMX.TableSelector() With {.Tables = tables}
             RunModal(Sub() ts.ShowDialog(), Sub(box) ts.btnCancel.PerformClick())
             Assert.Equal(LayerGenMMX.TableSelector.ReturnCodes.Cancel, ts.ReturnCode)
             Assert.True(f.Enabled)
