@@ -334,14 +334,14 @@ Partial Public Class MSAccessPlugin
 
 
         For Each row As DataRow In schemaTable.Rows
-            Dim newt As New LGTable
+            Dim newTable As New LGTable
 
             ' IsAccessView reads the schema again for every row instead of using TABLE_TYPE
             ' from this row.
-            newt.IsView = IsAccessView(row.Item("TABLE_NAME"))
+            newTable.IsView = IsAccessView(row.Item("TABLE_NAME"))
 
-            newt.TableName = row.Item("TABLE_NAME")
-            t.Add(newt)
+            newTable.TableName = row.Item("TABLE_NAME")
+            t.Add(newTable)
         Next
         Return t
 
@@ -748,7 +748,6 @@ Partial Public Class MSAccessPlugin
 #Region " Connection string "
 
     Private Function GetConnectionString() As String
-        Dim TmpConnString As String = ""
         ' The file name is read again from the options text box, so the connection always uses
         ' what the box holds right now.
         For Each ctrl As Control In m_OptionsControl.Controls
@@ -759,9 +758,7 @@ Partial Public Class MSAccessPlugin
 
         ' The path is wrapped in quotes so spaces or semicolons in it do not break the
         ' connection string.
-        TmpConnString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Chr(34) & m_DatabaseFileName & Chr(34)
-
-        Return TmpConnString
+        Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Chr(34) & m_DatabaseFileName & Chr(34)
     End Function
 
     ''' <summary>

@@ -193,94 +193,94 @@ Partial Public Class MSAccessPlugin
 	End Function
 
 	Public Function GetMSAccessFields(ByVal TableName As String) As DataTable
-		Dim dt As New DataTable
-		Dim dt2 As New DataTable
-		Dim dt3 As New DataTable
+		Dim schemaColumns As New DataTable
+		Dim fields As New DataTable
+		Dim orderedFields As New DataTable
 		Dim i As Integer
-		Dim dr As DataRow
-		Dim dr2 As DataRow
-		Dim dr3 As DataRow
-		Dim dr4 As DataRow
+		Dim newRow As DataRow
+		Dim schemaRow As DataRow
+		Dim fieldRow As DataRow
+		Dim orderedRow As DataRow
 
 
 		' These columns are added without a type, so they hold strings. Numbers written here, such
 		' as 4 or the ordinal, come back as text and are converted again where they are read.
-		dt2.Columns.Add("TABLE_NAME")
-		dt2.Columns.Add("COLUMN_NAME")
-		dt2.Columns.Add("TYPE_NAME")
-		dt2.Columns.Add("PRECISION")
-		dt2.Columns.Add("LENGTH")
-		dt2.Columns.Add("LOCATION")
+		fields.Columns.Add("TABLE_NAME")
+		fields.Columns.Add("COLUMN_NAME")
+		fields.Columns.Add("TYPE_NAME")
+		fields.Columns.Add("PRECISION")
+		fields.Columns.Add("LENGTH")
+		fields.Columns.Add("LOCATION")
 
-		dt3.Columns.Add("TABLE_NAME")
-		dt3.Columns.Add("COLUMN_NAME")
-		dt3.Columns.Add("TYPE_NAME")
-		dt3.Columns.Add("PRECISION")
-		dt3.Columns.Add("LENGTH")
-		dt3.Columns.Add("LOCATION")
+		orderedFields.Columns.Add("TABLE_NAME")
+		orderedFields.Columns.Add("COLUMN_NAME")
+		orderedFields.Columns.Add("TYPE_NAME")
+		orderedFields.Columns.Add("PRECISION")
+		orderedFields.Columns.Add("LENGTH")
+		orderedFields.Columns.Add("LOCATION")
 
 
 		' The restriction array is catalog, schema, table, column. Nothing means no filter, so
 		' every column of this table is returned.
-		dt = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, TableName, Nothing})
+		schemaColumns = m_Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, TableName, Nothing})
 
 
-		For Each dr2 In dt.Rows
-			dr = dt2.NewRow
-			dr("TABLE_NAME") = TableName
-			dr("COLUMN_NAME") = dr2("COLUMN_NAME")
+		For Each schemaRow In schemaColumns.Rows
+			newRow = fields.NewRow
+			newRow("TABLE_NAME") = TableName
+			newRow("COLUMN_NAME") = schemaRow("COLUMN_NAME")
 			' Turns the numeric OLE DB type code into the lower-case enum name, such as
 			' "varwchar". GetOLEType later maps that name back to the enum.
-			dr("TYPE_NAME") = GetAccessDataType(CType(dr2("DATA_TYPE"), Integer))
-			dr("PRECISION") = dr2("NUMERIC_PRECISION")
-			dr("LENGTH") = dr2("CHARACTER_MAXIMUM_LENGTH")
-			dr("LOCATION") = dr2("ORDINAL_POSITION")
+			newRow("TYPE_NAME") = GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer))
+			newRow("PRECISION") = schemaRow("NUMERIC_PRECISION")
+			newRow("LENGTH") = schemaRow("CHARACTER_MAXIMUM_LENGTH")
+			newRow("LOCATION") = schemaRow("ORDINAL_POSITION")
 
 			' Each type named in these checks gets a fixed byte size as its length, replacing
 			' whatever CHARACTER_MAXIMUM_LENGTH held.
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "integer" Then
-				dr("LENGTH") = 4
+			If GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer)) = "integer" Then
+				newRow("LENGTH") = 4
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "bigint" Or GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "double" Then
-				dr("LENGTH") = 8
+			If GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer)) = "bigint" Or GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer)) = "double" Then
+				newRow("LENGTH") = 8
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "date" Then
-				dr("LENGTH") = 16
+			If GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer)) = "date" Then
+				newRow("LENGTH") = 16
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "boolean" Then
-				dr("LENGTH") = 1
+			If GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer)) = "boolean" Then
+				newRow("LENGTH") = 1
 			End If
 
-			If GetAccessDataType(CType(dr2("DATA_TYPE"), Integer)) = "smallint" Then
-				dr("LENGTH") = 2
+			If GetAccessDataType(CType(schemaRow("DATA_TYPE"), Integer)) = "smallint" Then
+				newRow("LENGTH") = 2
 			End If
 
-			dt2.Rows.Add(dr)
+			fields.Rows.Add(newRow)
 		Next
 
 		' Rebuilds the rows in ORDINAL_POSITION order, because the schema query does not promise
 		' column order. For positions 3,1,2 the output is 1,2,3. It assumes positions run from 1
 		' to the row count. A row whose position falls outside that range is dropped, and a
 		' repeated position is copied twice.
-		For i = 0 To dt2.Rows.Count - 1
-			For Each dr3 In dt2.Rows
-				If CType(dr3("LOCATION"), Integer) = i + 1 Then
-					dr4 = dt3.NewRow
-					dr4("LENGTH") = dr3("LENGTH")
-					dr4("LOCATION") = dr3("LOCATION")
-					dr4("TABLE_NAME") = dr3("TABLE_NAME")
-					dr4("COLUMN_NAME") = dr3("COLUMN_NAME")
-					dr4("TYPE_NAME") = dr3("TYPE_NAME")
-					dr4("PRECISION") = dr3("PRECISION")
-					dt3.Rows.Add(dr4)
+		For i = 0 To fields.Rows.Count - 1
+			For Each fieldRow In fields.Rows
+				If CType(fieldRow("LOCATION"), Integer) = i + 1 Then
+					orderedRow = orderedFields.NewRow
+					orderedRow("LENGTH") = fieldRow("LENGTH")
+					orderedRow("LOCATION") = fieldRow("LOCATION")
+					orderedRow("TABLE_NAME") = fieldRow("TABLE_NAME")
+					orderedRow("COLUMN_NAME") = fieldRow("COLUMN_NAME")
+					orderedRow("TYPE_NAME") = fieldRow("TYPE_NAME")
+					orderedRow("PRECISION") = fieldRow("PRECISION")
+					orderedFields.Rows.Add(orderedRow)
 				End If
 			Next
 		Next
 
-		Return dt3
+		Return orderedFields
 	End Function
 
 	Protected Function GetSQLType(ByVal TableName As String, ByVal FieldName As String) As String
