@@ -332,7 +332,7 @@ Partial Public Class SQLServerPlugin
         SQLCmd.Parameters.Add("@table_type", SqlDbType.NVarChar)
         Dim tmpTable As DataTable = Nothing
         Dim ds As New DataSet
-        Dim ds2 As New DataSet
+        Dim dsViews As New DataSet
         SQLCmd.Parameters("@table_qualifier").Value = m_DatabaseName
         SQLCmd.Parameters("@table_owner").Value = "dbo"
         ' sp_tables takes its table type as a list of quoted names, so the single quotes are part
@@ -349,9 +349,9 @@ Partial Public Class SQLServerPlugin
         SQLCmd.Parameters("@table_type").Value = "'view'"
         sq = New SqlDataAdapter
         sq.SelectCommand = SQLCmd
-        sq.Fill(ds2)
+        sq.Fill(dsViews)
 
-        For Each drow As DataRow In ds2.Tables(0).Rows
+        For Each drow As DataRow In dsViews.Tables(0).Rows
             ' Views are copied into the first result, so the list holds all tables first and then
             ' all views.
             ds.Tables(0).ImportRow(drow)

@@ -305,25 +305,25 @@ Partial Public Class SQLServerPlugin
 
         For Each dbr As DataRow In ds.Tables(0).Rows
             ' One LGField is built per sp_columns row, in the order the procedure returns them.
-            Dim field1 As New LGField
-            field1.FieldName = CType(dbr.Item("COLUMN_NAME"), String)
+            Dim field As New LGField
+            field.FieldName = CType(dbr.Item("COLUMN_NAME"), String)
             ' LENGTH is the storage length reported by sp_columns, converted to UInteger.
-            field1.FieldLength = CType(dbr.Item("LENGTH"), UInteger)
-            field1.FieldType = GetOLEType(CType(dbr.Item("TYPE_NAME"), String))
+            field.FieldLength = CType(dbr.Item("LENGTH"), UInteger)
+            field.FieldType = GetOLEType(CType(dbr.Item("TYPE_NAME"), String))
             Try
                 ' PRECISION and SCALE come back as DBNull for types that have none, such as SCALE
                 ' on a varchar column. The failed cast is caught so the field keeps its default
                 ' value.
-                field1.FieldPrecision = CType(dbr.Item("PRECISION"), UInteger)
+                field.FieldPrecision = CType(dbr.Item("PRECISION"), UInteger)
             Catch ex As Exception
 
             End Try
             Try
-                field1.FieldScale = CType(dbr.Item("SCALE"), UInteger)
+                field.FieldScale = CType(dbr.Item("SCALE"), UInteger)
             Catch ex As Exception
 
             End Try
-            fields.Add(field1)
+            fields.Add(field)
         Next
         Return fields
     End Function
