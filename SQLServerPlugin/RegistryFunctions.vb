@@ -47,7 +47,6 @@ Public Class RegistryFunctions
         ByVal Value As Object) As Boolean
         Dim TheKey As Microsoft.Win32.RegistryKey
         Dim MySubKey As Microsoft.Win32.RegistryKey
-        Dim sError As String = ""
 
         TheKey = Nothing
 
