@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 Imports System.Collections
 Imports System.Security.Cryptography
 Imports LGInterfaces
-Imports EnhancedGlassButton.EnhancedGlassButton
+Imports EnhancedGlassButton
 
 Imports VB = Microsoft.VisualBasic
 
