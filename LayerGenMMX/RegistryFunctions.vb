@@ -50,7 +50,6 @@ Public Class RegistryFunctions
     ''' of Value.
     ''' </summary>
     Public Shared Function WriteToRegistry(ByVal ParentKeyHive As Microsoft.Win32.RegistryHive, ByVal SubKeyName As String, ByVal ValueName As String, ByVal Value As Object) As Boolean
-        Dim ErrorString As String = ""
         Dim PKey As Microsoft.Win32.RegistryKey
         Dim SubKey As Microsoft.Win32.RegistryKey
 
