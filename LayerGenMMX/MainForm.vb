@@ -1079,14 +1079,7 @@ Public Class MainForm
             'Add auto insert
             ' Only a run that wrote Procedures.SQL has procedures to insert.
             If Me.chkAutoInsert.Checked = True And strProceduresFile <> "" Then
-                Dim strProceduresPath As String
-
-                If Me.txtOutputDirectory.Text.EndsWith("\") Then
-                    strProceduresPath = Me.txtOutputDirectory.Text & "Procedures.SQL"
-                Else
-                    strProceduresPath = Me.txtOutputDirectory.Text & "\Procedures.SQL"
-                End If
-                Dim sr As New StreamReader(strProceduresPath)
+                Dim sr As New StreamReader(strProceduresFile)
                 Dim strProcedures As String = sr.ReadToEnd()
                 sr.Close()
                 objSQLPluginObject.SQLPlugin.AutoInsertProcedures(strProcedures)
